@@ -1,0 +1,189 @@
+//****************
+//Error Log Implementation
+using System;
+using System.Collections;
+using DaltaRia.Framework.Common.Constants;
+using DaltaRia.Framework.Common.Logging;
+
+//****************
+
+namespace DaltaRia.Framework.Common.Text
+{
+    /// <summary>
+    /// Collection helpers used to parse delimited text into keys and values
+    /// </summary>
+    public class TextCollections
+    {
+        //internal variable(s)
+        protected static ArrayList      g_alKeys        = new ArrayList();
+        /// <summary>
+        /// These fields are static, so every call and every caller shares them: each call clears or
+        /// replaces the same table and lists, and a result returned earlier changes when a later
+        /// call runs.
+        /// </summary>
+        protected static ArrayList      g_alJSVals      = new ArrayList();
+        protected static Hashtable      g_hsPairedVals  = new Hashtable();
+
+        // error message & log location object declarations
+        protected static string         g_ErrMsg        = "";
+        /// <summary>
+        /// Filled only when an exception is logged.
+        /// </summary>
+        protected static string         g_LogSource     = "";
+        protected static string         g_Client        = "";
+        protected static string         g_CRLF          = "";
+
+        public TextCollections()
+        {
+
+        }
+        //******************************************************
+        /// <summary>
+        /// Splits the delimited text into a hash table of key/value pairs.
+        /// </summary>
+        public static Hashtable PairedValues(char[] DelimPar, char[] DelimChd, string PairedVals, string LogVals)
+        {
+            //variable error handling
+            try
+            {
+                //pair(s) to be parsed into key & value:
+                string[] sRunParse = PairedVals.Split(DelimPar);
+                string[] sKeyValPair;
+                string sKeyID       = "";
+                string sVal         = "";
+
+                //first clear hash results
+                g_hsPairedVals.Clear();
+
+                //loop to setup hash results
+                for (int i = 0; i < sRunParse.Length; i++)
+                {
+                    // With DelimPar '|' and DelimChd '=', "a=1|b=2|c" gives a to 1, b to 2 and c
+                    // to "". Text after a second '=' is dropped, and an empty input or a trailing
+                    // '|' adds the key "".
+                    sKeyValPair = sRunParse[i].ToString().Split(DelimChd);
+                    sKeyID = sKeyValPair[0];
+                    if (sKeyValPair.Length > 1)
+                        sVal = sKeyValPair[1];
+                    else
+                        sVal = "";
+
+                    // Hashtable.Add throws on a repeated key, so the catch logs the error and the
+                    // table keeps only the pairs added before the repeat. A null input fails at
+                    // Split before Clear, so the previous contents are returned.
+                    g_hsPairedVals.Add(sKeyID, sVal);
+                }
+            }//end try
+            catch (Exception err)
+            {
+                //error log formatting
+                g_CRLF          = TextConstants.CRLF.ToString();
+                // LogVals is read as "source^client" to pick the event source and the CLIENT line.
+                g_LogSource     = FileLogger.ParseLogValues(LogVals, 0);
+                g_Client        = FileLogger.ParseLogValues(LogVals, 1);
+
+                g_ErrMsg = "CLIENT: " + g_Client + g_CRLF +
+                           "MESSAGE: " + err.Message + g_CRLF +
+                           "SOURCE: " + err.Source + g_CRLF +
+                           "STACK_TRACE: " + err.StackTrace;
+
+                //write to letter log
+                FileLogger.WriteLog(g_ErrMsg, g_LogSource, 1);
+            }//end catch
+            // The shared static table itself is returned, not a copy.
+            return g_hsPairedVals; 
+        }//end PairedValues()
+
+        //******************************************************
+        /// <summary>
+        /// Splits the delimited text into key/value pairs and returns the sorted values.
+        /// </summary>
+        public static ArrayList ListValues(char[] DelimPar, char[] DelimChd, string ListVals, string LogVals)
+        {
+            //variable error handling
+            try
+            {
+                //list(s) to be parsed to become value objects for page control(s):
+                string[] sValParse  = ListVals.Split(DelimPar);
+                string[] sKeyValPair;
+                string sKeyID       = "";
+                string sVal         = "";
+
+                //first clear hash results
+                g_hsPairedVals.Clear();
+
+                //load the entire list into hash table to sort unique list items off (if required)
+                for (int i = 0; i < sValParse.Length; i++)
+                {
+                    // Each item is split the same way as in PairedValues, and repeated keys throw
+                    // in the same way.
+                    sKeyValPair = sValParse[i].ToString().Split(DelimChd);
+                    sKeyID = sKeyValPair[0];
+                    if (sKeyValPair.Length > 1)
+                        sVal = sKeyValPair[1];
+                    else
+                        sVal = "";
+
+                    g_hsPairedVals.Add(sKeyID, sVal);
+                }
+
+                //remove duplicates & setup array
+                g_alJSVals = new ArrayList(g_hsPairedVals.Values);
+                // Strings are sorted with the default comparer, so "k1=b|k2=a" gives ["a","b"].
+                g_alJSVals.Sort();
+            }//end try
+            catch (Exception err)
+            {
+                //error log formatting
+                g_CRLF          = TextConstants.CRLF.ToString();
+                g_LogSource     = FileLogger.ParseLogValues(LogVals, 0);
+                g_Client        = FileLogger.ParseLogValues(LogVals, 1);
+
+                g_ErrMsg = "CLIENT: " + g_Client + g_CRLF +
+                           "MESSAGE: " + err.Message + g_CRLF +
+                           "SOURCE: " + err.Source + g_CRLF +
+                           "STACK_TRACE: " + err.StackTrace;
+
+                //write to letter log
+                FileLogger.WriteLog(g_ErrMsg, g_LogSource, 1);
+            }//end catch
+            // After an exception the list is not rebuilt, so the caller gets the list from the
+            // previous successful call.
+            return g_alJSVals;
+        }//end ListValues()
+
+        //******************************************************
+        /// <summary>
+        /// Returns a sorted list of Key values based upon the reference Hash Table.
+        /// </summary>
+        public static ArrayList  SortHash(Hashtable sHashVals, string LogVals)
+        {
+            //variable error handling
+            try
+            {
+                // A null table makes the ArrayList constructor throw, which lands in the catch.
+                g_alKeys = new ArrayList(sHashVals.Keys);
+                // Keys must all be comparable with one another; for example, mixing int and string
+                // keys makes Sort throw.
+                g_alKeys.Sort();
+            }//end try
+            catch (Exception err)
+            {
+                //error log formatting
+                g_CRLF          = TextConstants.CRLF.ToString();
+                g_LogSource     = FileLogger.ParseLogValues(LogVals, 0);
+                g_Client        = FileLogger.ParseLogValues(LogVals, 1);
+
+                g_ErrMsg = "CLIENT: " + g_Client + g_CRLF +
+                           "MESSAGE: " + err.Message + g_CRLF +
+                           "SOURCE: " + err.Source + g_CRLF +
+                           "STACK_TRACE: " + err.StackTrace;
+
+                //write to letter log
+                FileLogger.WriteLog(g_ErrMsg, g_LogSource, 1);
+            }//end catch
+            // On failure this is the key list from the previous successful call.
+            return g_alKeys;
+        }
+    }//end TextCollections class
+}

@@ -1,0 +1,124 @@
+/*
+ * Turns a DateTime into one string of digits by padding each date and time part with leading zeros
+ * and joining them from year down to millisecond. Each part is padded to its own fixed width: four
+ * digits for the year, two for month, day, hour and minute, and three for seconds. Milliseconds
+ * are not padded, so the length of the result changes with the millisecond value.
+ */
+using System;
+
+namespace DaltaRia.Framework.Common.Text
+{
+	/// <summary>
+	/// Builds compact timestamp strings from dates
+	/// </summary>
+	public class TimeFunctions
+	{
+        private enum eDateComponent
+        {
+            eYear,
+            eMonth,
+            eDay,
+            eHour,
+            eMinute,
+            eSecond,
+            eMillisecond
+        }
+        
+        //*******
+        public TimeFunctions()
+        {
+
+        }
+        public static string ConvertDateTimeToFullTimestamp(DateTime oDate)
+        {
+            //**********
+            //Establish result string
+            int iToken;
+            string sReturn;
+            string sYear    , sMonth   , sDay    , sHour, sMinute,
+                   sSecond  , sMilli;
+
+            // Each part is converted with ToString and checked against its required width before
+            // the parts are joined.
+            iToken      = (int)eDateComponent.eYear;
+            sYear       = CheckDateTimeComponentLength(eDateComp: (eDateComponent)iToken, sValue: oDate.Year.ToString());
+            iToken      = (int)eDateComponent.eMonth;
+	        sMonth      = CheckDateTimeComponentLength(eDateComp: (eDateComponent)iToken, sValue: oDate.Month .ToString());
+            iToken      = (int)eDateComponent.eDay;
+	        sDay        = CheckDateTimeComponentLength(eDateComp: (eDateComponent)iToken, sValue: oDate.Day.ToString());
+            iToken      = (int)eDateComponent.eHour;
+	        sHour       = CheckDateTimeComponentLength(eDateComp: (eDateComponent)iToken, sValue: oDate.Hour.ToString());
+            iToken      = (int)eDateComponent.eMinute;
+	        sMinute     = CheckDateTimeComponentLength(eDateComp: (eDateComponent)iToken, sValue: oDate.Minute.ToString());
+            iToken      = (int)eDateComponent.eSecond;
+	        sSecond     = CheckDateTimeComponentLength(eDateComp: (eDateComponent)iToken, sValue: oDate.Second.ToString());
+            iToken      = (int)eDateComponent.eMillisecond;
+	        sMilli      = CheckDateTimeComponentLength(eDateComp: (eDateComponent)iToken, sValue: oDate.Millisecond.ToString());            
+
+            // Example parts: month 3 gives "03", second 9 gives "009" and millisecond 45 stays
+            // "45", so the result ranges from 18 to 20 characters.
+            sReturn =   sYear  + sMonth + sDay + sHour + 
+                        sMinute   + sSecond + sMilli;
+
+	        return sReturn;
+        }
+        private static string CheckDateTimeComponentLength(eDateComponent eDateComp, string sValue)
+        {        
+            string sReturn  = "";
+            string sFiller  = "";
+            int iReqLen, i;
+            
+            // eMillisecond reaches the default with width 0, so its value is never padded.
+            switch ((int)(eDateComp))
+            {
+                case (int)eDateComponent.eYear:
+                    iReqLen         = 4;
+                    break;
+                // Seconds are padded to three digits.
+                case (int)eDateComponent.eSecond:
+                    iReqLen         = 3;
+                    break;
+                case (int)eDateComponent.eMonth:
+                case (int)eDateComponent.eDay:					
+                case (int)eDateComponent.eHour:
+                case (int)eDateComponent.eMinute:
+                    iReqLen         = 2;
+                    break;
+                default:
+                    iReqLen         = 0;
+                    break;
+            }
+
+            // DateTime.Year is always 1 to 9999. A two-digit year such as 24 becomes "2024", four
+            // digits pass unchanged, and years with one or three digits leave the part empty.
+            if ((int)(eDateComp) == (int)eDateComponent.eYear)
+            {
+                switch (sValue.Length)
+                {
+                    case 2:
+                        sReturn     = "20" + sValue;
+                        break;
+                    case 4:
+                        sReturn     = sValue;
+                        break;
+                }
+            }//end 4 digit Year fix
+            else //build the filler string
+            {            
+                // Builds iReqLen zeros and keeps the last iReqLen characters of zeros plus value:
+                // month "3" becomes "003", then "03". Values that are already long enough are used
+                // as they are.
+                for (i = 1; i <= iReqLen; i++)
+                    sFiller = sFiller + "0";
+
+                //add the filler to the front (if required)
+                if (sValue.Length < iReqLen)
+                    sReturn = TextFunctions.Right((sFiller + sValue), iReqLen);
+                else
+                    sReturn = sValue;
+            }
+
+            return sReturn;    
+        }
+    }
+}

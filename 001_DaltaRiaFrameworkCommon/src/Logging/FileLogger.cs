@@ -8,6 +8,7 @@
 using System;
 using System.Diagnostics;
 using DaltaRia.Framework.Common.Constants;
+using DaltaRia.Framework.Core.Logger;
 
 namespace DaltaRia.Framework.Common.Logging
 {
@@ -15,8 +16,15 @@ namespace DaltaRia.Framework.Common.Logging
 	/// Event Logger provides a class to write errors & warnings to the 
 	/// machines Event Log.
 	/// </summary>
-	public class FileLogger 
+	public class FileLogger : ILogger
 	{
+        //********************************************************************
+        // Objective:  ILogger entry, written as an error under the given source
+        public void log(LogType type, string source, string message, ref Exception err)
+        {
+            WriteLog(message, source, LoggingConstants.ERROR_LOG);
+        }
+
         //********************************************************************
         //Token Parsing
         //***********
@@ -62,12 +70,11 @@ namespace DaltaRia.Framework.Common.Logging
             {
                 //write entry containing the value of the ErrMsg argument to the application event log
                 // Verify that it exists, if not then create it.
-                if (!EventLog.SourceExists(LoggingConstants.LOGFILE_NAME))
+                if (!EventLog.SourceExists(LogSource))
                     EventLog.CreateEventSource(LogSource, LoggingConstants.LOGFILE_NAME);
 
-                // Registration depends on whether a source named LOGFILE_NAME exists; when it
-                // doesn't, LogSource is registered under that log. Creating a source needs
-                // administrative rights, and any failure there jumps straight to the catch.
+                // A source not yet registered is registered under LOGFILE_NAME. Creating a source
+                // needs administrative rights, and any failure there jumps straight to the catch.
                 EventLog myEvtLog       = new EventLog();
                 myEvtLog.Source         = LogSource;
 

@@ -344,10 +344,10 @@ Public Class TemplateConstructor
         Dim _cur_xmlfmt As String = ""
 
         Try
-            Dim xmlr As New Xml.XmlTextReader(FilePath)
+            Dim xmlr As New System.Xml.XmlTextReader(FilePath)
             ' With no resolver, external DTDs and entities in the template are not fetched.
             xmlr.XmlResolver = Nothing
-            xmlr.WhitespaceHandling = Xml.WhitespaceHandling.None
+            xmlr.WhitespaceHandling = System.Xml.WhitespaceHandling.None
 
             Do While Not xmlr.EOF
                 ' The tag match ignores case. Once the first match is found, any other element is
@@ -389,7 +389,7 @@ Public Class TemplateConstructor
                 If xmlr.IsEmptyElement Then
                     xmlr.Read()
                 End If
-                If xmlr.NodeType = Xml.XmlNodeType.EndElement Then
+                If xmlr.NodeType = System.Xml.XmlNodeType.EndElement Then
                     xmlr.Read()
                 End If
             Loop

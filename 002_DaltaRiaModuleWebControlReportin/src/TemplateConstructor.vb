@@ -1583,13 +1583,13 @@ Public Class TemplateConstructor
                             If m_cur_pos < 80 Then
                                 m_cur_pos = 80
                             End If
-                            ' Cells are taken by column position 2, 3 and 4, not by name, and
+                            ' Cells are taken by column position 2, 3, 4 and 5, not by name, and
                             ' drawn at x 40, 115, 215 and 315. The table's column order must
                             ' match.
                             gfx.DrawString(CStr(.Rows(_idx)(2)), _font, _mblack_brush, _xvalue, m_cur_pos)
                             gfx.DrawString(CStr(.Rows(_idx)(3)), _font, _mblack_brush, _xvalue + 75, m_cur_pos)
                             gfx.DrawString(CStr(.Rows(_idx)(4)), _font, _mblack_brush, _xvalue + 175, m_cur_pos)
-                            gfx.DrawString(CStr(.Rows(_idx)(4)), _font, _mblack_brush, _xvalue + 275, m_cur_pos)
+                            gfx.DrawString(CStr(.Rows(_idx)(5)), _font, _mblack_brush, _xvalue + 275, m_cur_pos)
                             _row_ctr += 1
                         Else
                             If UCase(_data_val) <> UCase(_Data_row(_hdr_field)) Then
@@ -1662,7 +1662,7 @@ Public Class TemplateConstructor
                                 gfx.DrawString(CStr(.Rows(_idx)(2)), _font, _mblack_brush, _xvalue, m_cur_pos)
                                 gfx.DrawString(CStr(.Rows(_idx)(3)), _font, _mblack_brush, _xvalue + 75, m_cur_pos)
                                 gfx.DrawString(CStr(.Rows(_idx)(4)), _font, _mblack_brush, _xvalue + 175, m_cur_pos)
-                                gfx.DrawString(CStr(.Rows(_idx)(4)), _font, _mblack_brush, _xvalue + 275, m_cur_pos)
+                                gfx.DrawString(CStr(.Rows(_idx)(5)), _font, _mblack_brush, _xvalue + 275, m_cur_pos)
                                 _row_ctr += 1
                             Else
                                 _data_val = CStr(_Data_row(_hdr_field))
@@ -1689,7 +1689,7 @@ Public Class TemplateConstructor
                                 gfx.DrawString(CStr(.Rows(_idx)(2)), _font, _mblack_brush, _xvalue, m_cur_pos)
                                 gfx.DrawString(CStr(.Rows(_idx)(3)), _font, _mblack_brush, _xvalue + 75, m_cur_pos)
                                 gfx.DrawString(CStr(.Rows(_idx)(4)), _font, _mblack_brush, _xvalue + 175, m_cur_pos)
-                                gfx.DrawString(CStr(.Rows(_idx)(4)), _font, _mblack_brush, _xvalue + 275, m_cur_pos)
+                                gfx.DrawString(CStr(.Rows(_idx)(5)), _font, _mblack_brush, _xvalue + 275, m_cur_pos)
                             End If
                         End If
                         _idx += 1

@@ -968,6 +968,7 @@ Public Property Client_Name() As String
         End Get
         Set(ByVal Value As String)
             _m_client_name = Value
+            m_client_name = Value
         End Set
     End Property
     <Bindable(True), DefaultValue(""), Category("Appearance")> _
@@ -995,6 +996,7 @@ Public Property Debug_On() As Integer
         End Get
         Set(ByVal Value As String)
             _m_log_source = Value
+            m_log_source = Value
         End Set
     End Property
 #End Region

@@ -1,5 +1,5 @@
+using System;
 using System.Diagnostics;
-using System.Linq;
 using DaltaRia.Framework.Common.Constants;
 using Xunit;
 
@@ -14,8 +14,20 @@ namespace DaltaRia.Framework.Common.Tests
 	{
 		public static EventLogEntry Find(string text)
 		{
-			return new EventLog(LoggingConstants.LOGFILE_NAME).Entries.Cast<EventLogEntry>()
-				.LastOrDefault(e => e.Message.Contains(text));
+			EventLogEntryCollection entries = new EventLog(LoggingConstants.LOGFILE_NAME).Entries;
+			for (int i = entries.Count - 1; i >= 0; i--)
+			{
+				try
+				{
+					if (entries[i].Message.Contains(text))
+						return entries[i];
+				}
+				catch (ArgumentOutOfRangeException)
+				{
+					// Mono can't read back an entry whose source holds a line break.
+				}
+			}
+			return null;
 		}
 	}
 }

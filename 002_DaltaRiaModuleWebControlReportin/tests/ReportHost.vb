@@ -80,9 +80,16 @@ Friend Module ReportHost
         End Using
     End Function
 
-    Friend Function LoggedEntry(ByVal text As String, Optional ByVal source As String = Nothing) As EventLogEntry
-        Return New EventLog(LoggingConstants.LOGFILE_NAME).Entries.Cast(Of EventLogEntry)().
-            LastOrDefault(Function(e) e.Message.Contains(text) AndAlso (source Is Nothing OrElse e.Source = source))
+    Friend Function LoggedEntry(ByVal text As String, ByVal source As String) As EventLogEntry
+        Dim entries As EventLogEntryCollection = New EventLog(LoggingConstants.LOGFILE_NAME).Entries
+        For i As Integer = entries.Count - 1 To 0 Step -1
+            Try
+                If entries(i).Source = source AndAlso entries(i).Message.Contains(text) Then Return entries(i)
+            Catch ex As ArgumentOutOfRangeException
+                ' Mono can't read back an entry whose source holds a line break.
+            End Try
+        Next
+        Return Nothing
     End Function
 
 End Module

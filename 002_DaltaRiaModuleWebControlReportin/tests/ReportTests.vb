@@ -64,7 +64,7 @@ Public Class ReportTests
         control.Template_Path = Path.Combine(folder, "missing.xml")
         control.Image_Config = ThreeImages(folder)
         Assert.True(File.Exists(control.EX_Report(Nothing)))
-        Assert.Equal(EventLogEntryType.Warning, LoggedEntry("The template file: missing.xml does not exist.").EntryType)
+        Assert.Equal(EventLogEntryType.Warning, LoggedEntry("The template file: missing.xml does not exist.", source).EntryType)
 
         ' Fewer than three images, or fewer than five criteria: nothing comes back, and the error is logged.
         control = NewReport(0, folder)

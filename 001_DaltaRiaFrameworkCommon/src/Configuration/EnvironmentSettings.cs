@@ -48,8 +48,8 @@ namespace DaltaRia.Framework.Common.Configuration
                 // The log text puts each field on its own line with CRLF, and the type 1 passed to
                 // WriteLog is LoggingConstants.ERROR_LOG.
                 g_CRLF      = TextConstants.CRLF.ToString();
-                g_LogSource = FileLogger.ParseLogValues(g_LogVals, 0);
-                g_Client    = FileLogger.ParseLogValues(g_LogVals, 1);
+                g_LogSource = FileLogger.ParseLogValues(LogVals, 0);
+                g_Client    = FileLogger.ParseLogValues(LogVals, 1);
 
                 g_ErrMsg = "CLIENT: " + g_Client + g_CRLF +
                            "MESSAGE: " + err.Message + g_CRLF +

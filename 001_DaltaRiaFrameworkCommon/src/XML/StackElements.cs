@@ -52,11 +52,7 @@ namespace DaltaRia.Framework.Common.XML
 							ChildElement parent = (ChildElement)elements.Peek();
 							parent.ChildElements.Add(se);
 		
-							if(reader.IsEmptyElement)
-							{
-								break;
-							}
-							else
+							if(!reader.IsEmptyElement)
 								elements.Push(se);
 						}
 

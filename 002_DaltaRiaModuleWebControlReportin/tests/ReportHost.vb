@@ -9,7 +9,7 @@ Friend Module ReportHost
 
     Friend ReadOnly RepoRoot As String = FindRepoRoot(AppDomain.CurrentDomain.BaseDirectory)
     Friend ReadOnly TemplatePath As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Templates", "ReportTemplate.xml")
-    Friend ReadOnly SampleCrimes As String = Path.Combine(RepoRoot, "example", "crimes.xml")
+    Friend ReadOnly SampleCrimes As String = Path.Combine(RepoRoot, "example", "site", "App_Data", "crimes.xml")
     Friend Const CrimeFields As String = "HDR_FIELD#CRIME_TYPE|LST_FIELDS#REPORT_DATE^Date^40$ADDRESS^Address^115$BEAT^Beat^215$STATUS^Status^315"
 
     Private Function FindRepoRoot(ByVal folder As String) As String

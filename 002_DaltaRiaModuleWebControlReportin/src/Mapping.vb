@@ -918,6 +918,7 @@ Partial Public Class Mapping
             'Initialize a few system variables
 
             m_log_source = map_log_Source
+            m_client_name = client_name
 
             m_page_size = page_size
             m_page_orientation = page_orientation

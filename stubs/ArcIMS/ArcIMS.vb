@@ -19,13 +19,11 @@ Public Class Map
     Public ReadOnly Extent As New Envelope
     Public ReadOnly Layers As New Layers
     Public ReadOnly Legend As New Legend
-    Private m_service As String = ""
 
     ''' <summary>
     ''' Binds the map to a service on the connector's server; False when either is missing.
     ''' </summary>
     Public Function InitMap(ByVal connector As ArcIMSConnector, ByVal service As String) As Boolean
-        m_service = service
         Return connector IsNot Nothing AndAlso connector.ServerName <> "" AndAlso service <> ""
     End Function
 

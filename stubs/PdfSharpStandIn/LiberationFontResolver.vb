@@ -4,8 +4,6 @@
 ' Black and Eras Bold ITC take the bold face. The host sets it once at its start:
 ' GlobalFontSettings.FontResolver = New PdfSharpStandIn.LiberationFontResolver()
 
-Imports PdfSharp.Fonts
-
 Namespace PdfSharpStandIn
     Public Class LiberationFontResolver
         Implements IFontResolver

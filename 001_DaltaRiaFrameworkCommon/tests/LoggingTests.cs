@@ -56,7 +56,7 @@ namespace DaltaRia.Framework.Common.Tests
 		{
 			Assert.Equal("VIEWER_ENTERPRISE", LoggingConstants.getLogSource_Values(LoggingConstants.eLogSource.VIEWER_ENTERPRISE));
 			Assert.Equal("APP_DOCIMPORT", LoggingConstants.getLogSource_Values(LoggingConstants.eLogSource.APP_DOCIMPORT));
-			Assert.Equal("VIEWER_UNTAGGED", LoggingConstants.getLogSource_Values(LoggingConstants.eLogSource.VIEWER_PORTAL));
+			Assert.Equal("VIEWER_UNTAGGED", LoggingConstants.getLogSource_Values((LoggingConstants.eLogSource)99));
 		}
 	}
 }

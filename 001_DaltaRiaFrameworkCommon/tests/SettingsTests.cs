@@ -26,6 +26,12 @@ namespace DaltaRia.Framework.Common.Tests
 			// What was read stays for the single-key overload too.
 			Assert.Equal("key-123", EnvironmentSettings.DaltaRiaSettings("DaltaRia_AuthKey", "SettingsTests^Client One"));
 			Assert.Null(EnvironmentSettings.DaltaRiaSettings("DaltaRia_Client", "SettingsTests^Client One"));
+
+			// A later call reads the variables again, with no error for the keys already held.
+			Environment.SetEnvironmentVariable("DaltaRia_Client", "Client Two");
+			string client = "client " + Guid.NewGuid();
+			Assert.Equal("Client Two", EnvironmentSettings.DaltaRiaSettings("DaltaRia_Client", "SettingsTests^" + client));
+			Assert.Null(EventLogEntries.Find("CLIENT: " + client));
 		}
 
 		class RegistrySettings : RegEditor
@@ -53,6 +59,7 @@ namespace DaltaRia.Framework.Common.Tests
 				// A missing key is logged, and the values read last come back.
 				Assert.Equal("alpha-beta", new RegistrySettings().Read(path + "Missing"));
 				Assert.Equal(LoggingConstants.LOGSOURCE_VIEWER_CRIMES, EventLogEntries.Find("ReadRegKey").Source);
+				Assert.False(RegistrySettings.Edit(path + "Missing"));
 			}
 			finally
 			{

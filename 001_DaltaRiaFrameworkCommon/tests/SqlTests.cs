@@ -20,6 +20,9 @@ namespace DaltaRia.Framework.Common.Tests
 		static readonly string ConnectionString = "Data Source=127.0.0.1," +
 			(Environment.GetEnvironmentVariable("SQLSERVER_STANDIN_PORT") ?? "14330") + ";User ID=sa;Password=standin";
 
+		// A pool of one connection: a connection that is not given back makes the next open time out.
+		static readonly string PoolOfOne = ConnectionString + ";Max Pool Size=1;Connect Timeout=2";
+
 		static string NewTable(string columns, params string[] rows)
 		{
 			string table = "t" + Guid.NewGuid().ToString("N");
@@ -57,6 +60,11 @@ namespace DaltaRia.Framework.Common.Tests
 			Assert.Null(reader.GetString("address"));
 			Assert.Throws<IndexOutOfRangeException>(() => reader.GetString("officer"));
 			Assert.False(reader.Read());
+
+			// Closing the reader gives its connection back.
+			DataFunctions.ConnectionString = PoolOfOne;
+			for (int i = 0; i < 2; i++)
+				DataFunctions.GetDataSet("SELECT id FROM " + table).Close();
 		}
 
 		[Fact]
@@ -66,7 +74,7 @@ namespace DaltaRia.Framework.Common.Tests
 			string name = "lookup " + table;
 			Cache cache = HttpRuntime.Cache;
 
-			DataCache.LookupCache(ref cache, name, "SELECT code, name FROM " + table, ConnectionString);
+			DataCache.LookupCache(ref cache, name, "SELECT code, name FROM " + table, PoolOfOne);
 			DataView view = (DataView)cache.Get(name);
 			NewTableRow(table, "3, 'Arson'");
 			DataCache.LookupCache(ref cache, name, "SELECT code, name FROM " + table, ConnectionString);
@@ -115,13 +123,14 @@ namespace DaltaRia.Framework.Common.Tests
 					new SqlCommand("INSERT INTO Theme_CSS_Items VALUES ('" + app + "', " + row + ")", connection).ExecuteNonQuery();
 			}
 			string folder = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())).FullName;
-			File.WriteAllText(Path.Combine(folder, "web.config"), "<configuration><appSettings><add key=\"DaltaRia_Common.Data.ConnectionString\" value=\"" + ConnectionString + "\"/></appSettings></configuration>");
+			File.WriteAllText(Path.Combine(folder, "web.config"), "<configuration><appSettings><add key=\"DaltaRia_Common.Data.ConnectionString\" value=\"" + PoolOfOne + "\"/></appSettings></configuration>");
 
 			Hashtable css = ThemeManager.SetupCSS("header^menu^sidebar", "home", app, folder);
 
 			Assert.Equal(2, css.Count);
 			Assert.Equal("css/header.css", css["header"]);
 			Assert.Equal("css/menu.css", css["menu"]);
+			Assert.Equal(css, ThemeManager.SetupCSS("header^menu^sidebar", "home", app, folder));
 		}
 	}
 }

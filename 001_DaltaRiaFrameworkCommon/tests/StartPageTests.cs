@@ -39,10 +39,10 @@ namespace DaltaRia.Framework.Common.Tests
 		}
 
 		[Fact]
-		public void ForZalteTroWithoutGTheStartPageLogsAndEnds()
+		public void ForZalteTroWithoutGTheStartPageRedirectsToTheGisApps()
 		{
-			Assert.Equal("", Request("ZalteTro", "Default.aspx", "a=1"));
-			Assert.Equal("VIEWER_CRIMES", EventLogEntries.Find("Initialization.Page_Load").Source);
+			Assert.Contains("http://gis.county.example/GisApps.htm?abs=1", Request("ZalteTro", "Default.aspx", "a=1"));
+			Assert.Contains("http://gis.county.example/GisApps.htm?abs=1", Request("ZalteTro", "Default.aspx", "g=2"));
 			Assert.Contains("<li>g = 1</li>", Request("ZalteTro", "Default.aspx", "g=1&a=1"));
 		}
 	}

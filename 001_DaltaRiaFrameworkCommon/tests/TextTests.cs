@@ -23,12 +23,19 @@ namespace DaltaRia.Framework.Common.Tests
 			Assert.Equal(2, pairs.Count);
 			Assert.Equal("2", pairs["y"]);
 			Assert.Equal("TextTests", EventLogEntries.Find("CLIENT: repeat").Source);
+
+			// A table handed back earlier is not changed by a later call.
+			Hashtable first = TextCollections.PairedValues(Pipe, Equal, "a=1", "TextTests^client");
+			TextCollections.PairedValues(Pipe, Equal, "b=2", "TextTests^client");
+			Assert.Equal("1", Assert.Single(first.Values));
 		}
 
 		[Fact]
 		public void ListValuesAndSortHashGiveSortedValuesAndKeys()
 		{
 			Assert.Equal(new ArrayList { "a", "b", "c" }, TextCollections.ListValues(Pipe, Equal, "k1=c|k2=a|k3=b", "TextTests^client"));
+			// A list that fails gives none of an earlier call's values.
+			Assert.Empty(TextCollections.ListValues(Pipe, Equal, "k1=c|k1=a", "TextTests^client"));
 
 			Hashtable table = new Hashtable { { "pear", 1 }, { "apple", 2 }, { "fig", 3 } };
 			Assert.Equal(new ArrayList { "apple", "fig", "pear" }, TextCollections.SortHash(table, "TextTests^client"));
@@ -47,7 +54,7 @@ namespace DaltaRia.Framework.Common.Tests
 		[Fact]
 		public void FullTimestampPadsEachPartToItsWidth()
 		{
-			Assert.Equal("20240305070800945", TimeFunctions.ConvertDateTimeToFullTimestamp(new DateTime(2024, 3, 5, 7, 8, 9, 45)));
+			Assert.Equal("202403050708009045", TimeFunctions.ConvertDateTimeToFullTimestamp(new DateTime(2024, 3, 5, 7, 8, 9, 45)));
 		}
 
 		[Fact]

@@ -47,9 +47,12 @@ namespace DaltaRia.Framework.Common.Tests
 		}
 
 		[Fact]
-		public void SearchWithNoTagTakesTheAttributeThatXMLValueNames()
+		public void SearchWithNoTagFindsTheAttributeByNameAndTakesTheOneThatXMLValueNames()
 		{
-			Assert.Equal("logo.png", GPXMLParser.XMLParserSearch(WriteXml(Settings), "", "LOGO"));
+			string file = WriteXml(Settings);
+
+			Assert.Equal("logo.png", GPXMLParser.XMLParserSearch(file, "", "FILE"));
+			Assert.Equal("", GPXMLParser.XMLParserSearch(file, "", "logo"));
 		}
 
 		[Fact]

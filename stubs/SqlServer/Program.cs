@@ -6,8 +6,8 @@
  * SQLSERVER_STANDIN_DB (in memory when unset), and comes back as COLMETADATA, ROW and DONE tokens,
  * or as an ERROR token. Columns are typed from their declared types: int, smallint, tinyint,
  * bigint, bit, float/real/decimal, date/time and the rest as nvarchar. "CREATE PROCEDURE name
- * @a type, ... AS <select>" is kept, and a batch that names a procedure, with named or positional
- * arguments, runs its select with them bound as parameters. The files named on the command line
+ * @a type, ... AS <select>" is kept, and a batch that names a procedure, with positional arguments
+ * and then named ones, runs its select with them bound as parameters. The files named on the command line
  * are run at start, batch by batch between GO lines.
  */
 using System;
@@ -216,9 +216,14 @@ static class Program
 		string[] names = procedure[0].Split(',', StringSplitOptions.RemoveEmptyEntries);
 		object[] values = new object[names.Length];
 		int position = 0;
+		bool named = false;
 		string arguments = call.Groups[2].Value.Trim();
 		for (Match argument = Argument.Match(arguments); argument.Success && arguments != "" && argument.Index < arguments.Length; argument = argument.NextMatch(), position++)
 		{
+			// As in SQL Server, once an argument is named every later one must be named too.
+			named |= argument.Groups[1].Success;
+			if (named && !argument.Groups[1].Success)
+				throw new ArgumentException("Parameter " + (position + 1) + " of " + call.Groups[1].Value + " follows a named one and must be named too.");
 			int index = argument.Groups[1].Success ? Array.FindIndex(names, n => n.Equals(argument.Groups[1].Value, StringComparison.OrdinalIgnoreCase)) : position;
 			if (index < 0 || index >= names.Length)
 				throw new ArgumentException("Procedure " + call.Groups[1].Value + " has no parameter " + (argument.Groups[1].Success ? argument.Groups[1].Value : "at position " + (position + 1)) + ".");

@@ -1,9 +1,9 @@
 /*
  * Loads three machine-level environment variables into one static Hashtable and hands back either
  * the whole table or a single value looked up by key. Both overloads fill the same shared table,
- * so values loaded by one call stay there for every later call and for both overloads. When a
- * variable can't be read, the exception is formatted into a CLIENT/MESSAGE/SOURCE/STACK_TRACE text
- * and written through FileLogger as an error entry.
+ * so values loaded by one call stay there for every later call and for both overloads; each call
+ * sets them again. When a variable can't be read, the exception is formatted into a
+ * CLIENT/MESSAGE/SOURCE/STACK_TRACE text and written through FileLogger as an error entry.
  */
 using System;
 using System.Collections;
@@ -39,9 +39,9 @@ namespace DaltaRia.Framework.Common.Configuration
 			{
 				// GetEnvironmentVariable returns null for an unset variable, and the ToString call
 				// then throws; the variables added before the missing one stay in the table.
-				hshEnvironment.Add("DaltaRia_ConfigDir", Environment.GetEnvironmentVariable("DaltaRia_ConfigDir").ToString());
-				hshEnvironment.Add("DaltaRia_AuthKey",	 Environment.GetEnvironmentVariable("DaltaRia_AuthKey").ToString());
-				hshEnvironment.Add("DaltaRia_Client",	 Environment.GetEnvironmentVariable("DaltaRia_Client").ToString());
+				hshEnvironment["DaltaRia_ConfigDir"] = Environment.GetEnvironmentVariable("DaltaRia_ConfigDir").ToString();
+				hshEnvironment["DaltaRia_AuthKey"]	  = Environment.GetEnvironmentVariable("DaltaRia_AuthKey").ToString();
+				hshEnvironment["DaltaRia_Client"]	  = Environment.GetEnvironmentVariable("DaltaRia_Client").ToString();
 			}
 			catch (Exception err)
 			{   //error log formatting
@@ -70,9 +70,9 @@ namespace DaltaRia.Framework.Common.Configuration
 		{
 			try
 			{
-				hshEnvironment.Add("DaltaRia_ConfigDir", Environment.GetEnvironmentVariable("DaltaRia_ConfigDir").ToString());
-				hshEnvironment.Add("DaltaRia_AuthKey",	 Environment.GetEnvironmentVariable("DaltaRia_AuthKey").ToString());
-				hshEnvironment.Add("DaltaRia_Client",	 Environment.GetEnvironmentVariable("DaltaRia_Client").ToString());
+				hshEnvironment["DaltaRia_ConfigDir"] = Environment.GetEnvironmentVariable("DaltaRia_ConfigDir").ToString();
+				hshEnvironment["DaltaRia_AuthKey"]	  = Environment.GetEnvironmentVariable("DaltaRia_AuthKey").ToString();
+				hshEnvironment["DaltaRia_Client"]	  = Environment.GetEnvironmentVariable("DaltaRia_Client").ToString();
 				
                 hshEnvironment.ContainsKey(Key.ToString());
 			}

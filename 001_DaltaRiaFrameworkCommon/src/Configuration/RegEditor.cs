@@ -2,8 +2,8 @@
  * Reads the first two values under a local-machine registry key and returns them joined by a
  * hyphen, and separately opens a key for writing and sets a value named Domain on it. Both methods
  * share static fields, so the key handle and the two read values are common to all instances and
- * all calls. Failures are formatted, written through FileLogger under the crimes viewer source,
- * and echoed to the console.
+ * all calls; the handle is closed before each method returns. Failures are formatted, written
+ * through FileLogger under the crimes viewer source, and echoed to the console.
  */
 using System;
 using Microsoft.Win32;
@@ -60,6 +60,7 @@ namespace DaltaRia.Framework.Common.Configuration
             }
 
             //release key & exit
+            if (regkey != null) regkey.Close();
             regkey = null;
             // The char is appended as text, so values "alpha" and "beta" give "alpha-beta".
             return val0 + '-' + val1;
@@ -67,6 +68,7 @@ namespace DaltaRia.Framework.Common.Configuration
         protected static bool EditKey(string KeyPath)
         {
             Boolean WriteAccess = true;
+            Boolean Edited = false;
 
             try
             {
@@ -79,6 +81,7 @@ namespace DaltaRia.Framework.Common.Configuration
                 regkey.SetValue("Domain", "Workgroup");
                 // Flush pushes the change to the registry store before the handle is dropped.
                 Registry.LocalMachine.Flush();
+                Edited = true;
             }
             catch (Exception err)
             {
@@ -95,9 +98,10 @@ namespace DaltaRia.Framework.Common.Configuration
             }
 
             //release key & exit
+            if (regkey != null) regkey.Close();
             regkey = null;
-            // True is returned on both the success path and the logged-failure path.
-            return true;
+            // False when the edit failed and was logged.
+            return Edited;
         }
     }
 }

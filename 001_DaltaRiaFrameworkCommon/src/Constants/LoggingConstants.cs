@@ -55,6 +55,10 @@ namespace DaltaRia.Framework.Common.Constants
                     return LOGSOURCE_VIEWER_ECONDEV;
                 case eLogSource.VIEWER_ENTERPRISE:
                     return LOGSOURCE_VIEWER_ENTERPRISE;
+                case eLogSource.VIEWER_PROFESSIONAL:
+                    return LOGSOURCE_VIEWER_PROFESSIONAL;
+                case eLogSource.VIEWER_PORTAL:
+                    return LOGSOURCE_VIEWER_PORTAL;
                 // Any value without its own case, including an integer cast to eLogSource that is
                 // outside 0 to 6, gives VIEWER_UNTAGGED.
                 default: //NONE

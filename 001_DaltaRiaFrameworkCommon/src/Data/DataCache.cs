@@ -29,7 +29,7 @@ namespace DaltaRia.Framework.Common.Data
                 {
                     // Get a DataView from the data source. 
                     DataFunctions.ConnectionString = ConnString;
-                    DataFunctions.GetDataSet(SQLQuery);
+                    DataFunctions.GetDataSet(SQLQuery).Close();
 
                     SqlConnection myConnection = new SqlConnection(DataFunctions.ConnectionString);
                     SqlDataAdapter myCommand = new SqlDataAdapter(SQLQuery, myConnection);

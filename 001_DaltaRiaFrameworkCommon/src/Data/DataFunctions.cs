@@ -40,8 +40,8 @@ namespace DaltaRia.Framework.Common.Data
 			//RecordSet
 			objConn.Open();
 			// The connection stays open while the reader is in use, and the reader is the only
-			// object returned to the caller.
-			SqlDataReader reader  = objCmd.ExecuteReader();
+			// object returned to the caller: closing it closes the connection.
+			SqlDataReader reader  = objCmd.ExecuteReader(CommandBehavior.CloseConnection);
 			
 			return reader;
 		}

@@ -14,16 +14,6 @@ namespace DaltaRia.Framework.Common.Text
     /// </summary>
     public class TextCollections
     {
-        //internal variable(s)
-        protected static ArrayList      g_alKeys        = new ArrayList();
-        /// <summary>
-        /// These fields are static, so every call and every caller shares them: each call clears or
-        /// replaces the same table and lists, and a result returned earlier changes when a later
-        /// call runs.
-        /// </summary>
-        protected static ArrayList      g_alJSVals      = new ArrayList();
-        protected static Hashtable      g_hsPairedVals  = new Hashtable();
-
         // error message & log location object declarations
         protected static string         g_ErrMsg        = "";
         /// <summary>
@@ -43,6 +33,9 @@ namespace DaltaRia.Framework.Common.Text
         /// </summary>
         public static Hashtable PairedValues(char[] DelimPar, char[] DelimChd, string PairedVals, string LogVals)
         {
+            // Each call fills a table of its own, so a table handed back earlier stays as it was.
+            Hashtable hsPairedVals = new Hashtable();
+
             //variable error handling
             try
             {
@@ -51,9 +44,6 @@ namespace DaltaRia.Framework.Common.Text
                 string[] sKeyValPair;
                 string sKeyID       = "";
                 string sVal         = "";
-
-                //first clear hash results
-                g_hsPairedVals.Clear();
 
                 //loop to setup hash results
                 for (int i = 0; i < sRunParse.Length; i++)
@@ -70,8 +60,8 @@ namespace DaltaRia.Framework.Common.Text
 
                     // Hashtable.Add throws on a repeated key, so the catch logs the error and the
                     // table keeps only the pairs added before the repeat. A null input fails at
-                    // Split before Clear, so the previous contents are returned.
-                    g_hsPairedVals.Add(sKeyID, sVal);
+                    // Split, so the table comes back empty.
+                    hsPairedVals.Add(sKeyID, sVal);
                 }
             }//end try
             catch (Exception err)
@@ -90,8 +80,7 @@ namespace DaltaRia.Framework.Common.Text
                 //write to letter log
                 FileLogger.WriteLog(g_ErrMsg, g_LogSource, 1);
             }//end catch
-            // The shared static table itself is returned, not a copy.
-            return g_hsPairedVals; 
+            return hsPairedVals; 
         }//end PairedValues()
 
         //******************************************************
@@ -100,6 +89,9 @@ namespace DaltaRia.Framework.Common.Text
         /// </summary>
         public static ArrayList ListValues(char[] DelimPar, char[] DelimChd, string ListVals, string LogVals)
         {
+            Hashtable hsPairedVals = new Hashtable();
+            ArrayList alJSVals = new ArrayList();
+
             //variable error handling
             try
             {
@@ -108,9 +100,6 @@ namespace DaltaRia.Framework.Common.Text
                 string[] sKeyValPair;
                 string sKeyID       = "";
                 string sVal         = "";
-
-                //first clear hash results
-                g_hsPairedVals.Clear();
 
                 //load the entire list into hash table to sort unique list items off (if required)
                 for (int i = 0; i < sValParse.Length; i++)
@@ -124,13 +113,13 @@ namespace DaltaRia.Framework.Common.Text
                     else
                         sVal = "";
 
-                    g_hsPairedVals.Add(sKeyID, sVal);
+                    hsPairedVals.Add(sKeyID, sVal);
                 }
 
                 //remove duplicates & setup array
-                g_alJSVals = new ArrayList(g_hsPairedVals.Values);
+                alJSVals = new ArrayList(hsPairedVals.Values);
                 // Strings are sorted with the default comparer, so "k1=b|k2=a" gives ["a","b"].
-                g_alJSVals.Sort();
+                alJSVals.Sort();
             }//end try
             catch (Exception err)
             {
@@ -147,9 +136,8 @@ namespace DaltaRia.Framework.Common.Text
                 //write to letter log
                 FileLogger.WriteLog(g_ErrMsg, g_LogSource, 1);
             }//end catch
-            // After an exception the list is not rebuilt, so the caller gets the list from the
-            // previous successful call.
-            return g_alJSVals;
+            // After an exception the list is not built, so the caller gets an empty list.
+            return alJSVals;
         }//end ListValues()
 
         //******************************************************
@@ -158,14 +146,16 @@ namespace DaltaRia.Framework.Common.Text
         /// </summary>
         public static ArrayList  SortHash(Hashtable sHashVals, string LogVals)
         {
+            ArrayList alKeys = new ArrayList();
+
             //variable error handling
             try
             {
                 // A null table makes the ArrayList constructor throw, which lands in the catch.
-                g_alKeys = new ArrayList(sHashVals.Keys);
+                alKeys = new ArrayList(sHashVals.Keys);
                 // Keys must all be comparable with one another; for example, mixing int and string
                 // keys makes Sort throw.
-                g_alKeys.Sort();
+                alKeys.Sort();
             }//end try
             catch (Exception err)
             {
@@ -182,8 +172,8 @@ namespace DaltaRia.Framework.Common.Text
                 //write to letter log
                 FileLogger.WriteLog(g_ErrMsg, g_LogSource, 1);
             }//end catch
-            // On failure this is the key list from the previous successful call.
-            return g_alKeys;
+            // A null table gives an empty list, and keys that can't be compared come back unsorted.
+            return alKeys;
         }
     }//end TextCollections class
 }

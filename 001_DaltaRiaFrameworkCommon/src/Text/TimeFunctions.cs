@@ -1,8 +1,8 @@
 /*
  * Turns a DateTime into one string of digits by padding each date and time part with leading zeros
  * and joining them from year down to millisecond. Each part is padded to its own fixed width: four
- * digits for the year, two for month, day, hour and minute, and three for seconds. Milliseconds
- * are not padded, so the length of the result changes with the millisecond value.
+ * digits for the year, two for month, day, hour and minute, and three for seconds and
+ * milliseconds, so every result is 18 characters long.
  */
 using System;
 
@@ -55,8 +55,8 @@ namespace DaltaRia.Framework.Common.Text
             iToken      = (int)eDateComponent.eMillisecond;
 	        sMilli      = CheckDateTimeComponentLength(eDateComp: (eDateComponent)iToken, sValue: oDate.Millisecond.ToString());            
 
-            // Example parts: month 3 gives "03", second 9 gives "009" and millisecond 45 stays
-            // "45", so the result ranges from 18 to 20 characters.
+            // Example parts: month 3 gives "03", second 9 gives "009" and millisecond 45 gives
+            // "045".
             sReturn =   sYear  + sMonth + sDay + sHour + 
                         sMinute   + sSecond + sMilli;
 
@@ -68,14 +68,14 @@ namespace DaltaRia.Framework.Common.Text
             string sFiller  = "";
             int iReqLen, i;
             
-            // eMillisecond reaches the default with width 0, so its value is never padded.
             switch ((int)(eDateComp))
             {
                 case (int)eDateComponent.eYear:
                     iReqLen         = 4;
                     break;
-                // Seconds are padded to three digits.
+                // Seconds and milliseconds are padded to three digits.
                 case (int)eDateComponent.eSecond:
+                case (int)eDateComponent.eMillisecond:
                     iReqLen         = 3;
                     break;
                 case (int)eDateComponent.eMonth:
@@ -89,17 +89,17 @@ namespace DaltaRia.Framework.Common.Text
                     break;
             }
 
-            // DateTime.Year is always 1 to 9999. A two-digit year such as 24 becomes "2024", four
-            // digits pass unchanged, and years with one or three digits leave the part empty.
+            // DateTime.Year is always 1 to 9999. Four digits pass unchanged, and a shorter year is
+            // padded with zeros: year 1 gives "0001".
             if ((int)(eDateComp) == (int)eDateComponent.eYear)
             {
                 switch (sValue.Length)
                 {
-                    case 2:
-                        sReturn     = "20" + sValue;
-                        break;
                     case 4:
                         sReturn     = sValue;
+                        break;
+                    default:
+                        sReturn     = TextFunctions.Right(("000" + sValue), 4);
                         break;
                 }
             }//end 4 digit Year fix

@@ -14,12 +14,12 @@ namespace DaltaRia.Framework.Common.UserInterface
 	public class Initialization : System.Web.UI.Page
 	{
 
-		protected static string g_ErrMsg = "";
-		protected static string g_LogSource = "";
-		protected static string g_Client = "";
-		protected static string g_CRLF = "";
+		protected string g_ErrMsg = "";
+		protected string g_LogSource = "";
+		protected string g_Client = "";
+		protected string g_CRLF = "";
 		
-		protected static string g_LogValues = "";
+		protected string g_LogValues = "";
 		public Initialization()
 		{
 		}
@@ -36,9 +36,10 @@ namespace DaltaRia.Framework.Common.UserInterface
 			int i = 0;
 			try
 			{
-				if (ClName.Trim() == "ZalteTro".ToString() && Request["g"].Trim() != "1")
+				if (ClName.Trim() == "ZalteTro".ToString() && (Request["g"] ?? "").Trim() != "1")
 				{
-					Server.Transfer("http://gis.county.example/GisApps.htm?abs=1");
+					Response.Redirect("http://gis.county.example/GisApps.htm?abs=1", false);
+					return;
 				}
 				
 				sNewUrl = "pv_init.aspx?";
@@ -52,7 +53,7 @@ namespace DaltaRia.Framework.Common.UserInterface
 						{
 							sURLParams +=  "&";
 						}
-						sURLParams += Request.QueryString.AllKeys[i].ToString() + "=" + Request[Request.QueryString.Keys[i].Trim()];
+						sURLParams += Request.QueryString.AllKeys[i].ToString() + "=" + HttpUtility.UrlEncode(Request[Request.QueryString.Keys[i].Trim()]);
 					}
 					
 				}

@@ -32,7 +32,7 @@ namespace DaltaRia.Framework.Common.UserInterface
 
 			CSSItems = CSSItemList.Split('^');
 			
-			sSproc = "sproc_Theme_Get_CSS_Items  @AppName='" + (CSSApp ?? "").Replace("'", "''") + "', '" + (CSSPage ?? "").Replace("'", "''") + "'";
+			sSproc = "sproc_Theme_Get_CSS_Items  @AppName='" + (CSSApp ?? "").Replace("'", "''") + "', @PageName='" + (CSSPage ?? "").Replace("'", "''") + "'";
 			SqlDataReader SQLRdr = DataFunctions.GetDataSet(sSproc.ToString());
 
 			while (SQLRdr.Read())
@@ -47,6 +47,7 @@ namespace DaltaRia.Framework.Common.UserInterface
 				}
 				
 			}
+			SQLRdr.Close();
 			
 			return hashCSS;
 

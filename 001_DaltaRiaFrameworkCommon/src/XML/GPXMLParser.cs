@@ -22,12 +22,13 @@ namespace DaltaRia.Framework.Common.XML
 		}
 
 		
-		private static bool m_bStopSearch = false;
-		private static bool m_bCheckForElem = false;
-		private static bool m_bIsTag = false;
+		// Each thread keeps its own search state, so requests parsing at once don't share it.
+		[ThreadStatic] private static bool m_bStopSearch;
+		[ThreadStatic] private static bool m_bCheckForElem;
+		[ThreadStatic] private static bool m_bIsTag;
 		
-		private static string m_KeyName = "";
-		private static string m_KeyValue = "";
+		[ThreadStatic] private static string m_KeyName;
+		[ThreadStatic] private static string m_KeyValue;
 
 		private static void XMLParserReadOnly(ChildElement se, int depth, string ElemTagName,
 			string AttrTagKey, ref string MatchValue)
@@ -40,7 +41,7 @@ namespace DaltaRia.Framework.Common.XML
 					
 					if (!m_bCheckForElem)
 					{
-						foreach (string AttrTag in se.Attributes.Values)
+						foreach (string AttrTag in se.Attributes.Keys)
 						{
 							if (AttrTag.ToLower() == AttrTagKey.ToLower())
 							{
@@ -113,7 +114,7 @@ namespace DaltaRia.Framework.Common.XML
 			string returnValue = "";
 			
 			
-			XmlTextReader Rdr;
+			XmlTextReader Rdr = null;
 			StackElements PED;
 			ChildElement se;
 			int iStartingDepth = 48;
@@ -152,6 +153,7 @@ namespace DaltaRia.Framework.Common.XML
 			{
 				
 				PED = null;
+				if (Rdr != null) Rdr.Close();
 				Rdr = null;
 				se  = null;
 			}
@@ -166,7 +168,7 @@ namespace DaltaRia.Framework.Common.XML
 			String sReturnValue = "";
 			
 			
-			XmlTextReader Rdr;
+			XmlTextReader Rdr = null;
 			StackElements PED;
 			ChildElement se;
 			int iStartingDepth = 48;
@@ -211,6 +213,7 @@ namespace DaltaRia.Framework.Common.XML
 			{
 
 				PED = null;
+				if (Rdr != null) Rdr.Close();
 				Rdr = null;
 				se  = null;
 			}

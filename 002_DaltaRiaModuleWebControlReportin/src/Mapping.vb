@@ -21,81 +21,81 @@ Partial Public Class Mapping
 
 #Region "Variables"
 
-    Private Shared m_page_size As Integer = 104
-    Private Shared m_page_orientation As Int32 = 0
-    Private Shared m_map_fname As String
-    Private Shared m_ov_fname As String
-    Private Shared m_legend_fname As String
-    Private Shared m_map_service As String = "'"
-    Private Shared m_ov_height As Int32
+    Private m_page_size As Integer = 104
+    Private m_page_orientation As Int32 = 0
+    Private m_map_fname As String
+    Private m_ov_fname As String
+    Private m_legend_fname As String
+    Private m_map_service As String = "'"
+    Private m_ov_height As Int32
     ''' <summary>
     ''' Overview box thresholds, in map units. A view whose span is at or below these in either
     ''' direction gets a widened box.
     ''' </summary>
-    Private Shared m_ov_threshold_x As Int32 = 5000
-    Private Shared m_ov_threshold_y As Int32 = 5000
+    Private m_ov_threshold_x As Int32 = 5000
+    Private m_ov_threshold_y As Int32 = 5000
 
     'ArcIMS Connection
-    Private Shared m_AIMSConnector As ArcIMSConnector
-    Private Shared m_main_map, m_overview_map As Map
+    Private m_AIMSConnector As ArcIMSConnector
+    Private m_main_map, m_overview_map As Map
 
     'Layer Name
-    Private Shared m_acetate_lyr As String = "AcetatLayer"
+    Private m_acetate_lyr As String = "AcetatLayer"
     ''' <summary>
     ''' These names must match the names the render methods give their acetate layers. Otherwise the
     ''' removals after Refresh will not find them.
     ''' </summary>
-    Private Shared m_scalebar_lyr As Object = "ScaleBar"
-    Private Shared m_north_arrow_lyr As Object = "NorthArrow"
-    Private Shared m_ov_lyr As String = "OVMapBox"
-    Private Shared m_highlight_layer_name As String = "HighlightLayer"
+    Private m_scalebar_lyr As Object = "ScaleBar"
+    Private m_north_arrow_lyr As Object = "NorthArrow"
+    Private m_ov_lyr As String = "OVMapBox"
+    Private m_highlight_layer_name As String = "HighlightLayer"
 
     'Log File
-    Private Shared lockObj As Object = New Object
-    Private Shared m_log_source As String = ""
+    Private lockObj As Object = New Object
+    Private m_log_source As String = ""
 
     'Error Description
-    Private Shared m_error_desc As String = ""
-    Private Shared m_client_name As String = ""
+    Private m_error_desc As String = ""
+    Private m_client_name As String = ""
 
     'Keep ArcIMS Server URL from config file
-    Private Shared m_map_svc_main As String = ""
-    Private Shared m_map_svc_ov As String = ""
-    Private Shared m_map_server_name As String = ""
+    Private m_map_svc_main As String = ""
+    Private m_map_svc_ov As String = ""
+    Private m_map_server_name As String = ""
     'Initialize map service
-    Private Shared InitMainMapSuccess As Boolean = False
-    Private Shared InitOverViewMapSuccess As Boolean = False
+    Private InitMainMapSuccess As Boolean = False
+    Private InitOverViewMapSuccess As Boolean = False
 
     'Map Extent from config file
-    Private Shared m_min_x, m_max_x, m_min_y, m_max_y As Double
-    Private Shared m_map_scale As String = ""
+    Private m_min_x, m_max_x, m_min_y, m_max_y As Double
+    Private m_map_scale As String = ""
 
     'Map Legend Size from config file
-    Private Shared m_legend_height As Double
-    Private Shared m_legend_width As Double
-    Private Shared m_legend_x As Double
-    Private Shared m_legend_y As Double
+    Private m_legend_height As Double
+    Private m_legend_width As Double
+    Private m_legend_x As Double
+    Private m_legend_y As Double
 
     'Map Legend Format
-    Private Shared m_leg_font As String = ""
-    Private Shared m_leg_lyr_font_size As String = ""
-    Private Shared m_leg_val_font_size As String = ""
+    Private m_leg_font As String = ""
+    Private m_leg_lyr_font_size As String = ""
+    Private m_leg_val_font_size As String = ""
 
     'Map Overview Size from config file
-    Private Shared m_overview_height As Double
-    Private Shared m_overview_width As Double
-    Private Shared m_overview_x As Double
-    Private Shared m_overview_y As Double
+    Private m_overview_height As Double
+    Private m_overview_width As Double
+    Private m_overview_x As Double
+    Private m_overview_y As Double
 
     'Map Main Size from config file
-    Private Shared m_main_height As Double
-    Private Shared m_main_width As Double
-    Private Shared m_main_x As Double
-    Private Shared m_main_y As Double
+    Private m_main_height As Double
+    Private m_main_width As Double
+    Private m_main_x As Double
+    Private m_main_y As Double
 
     'Logging
-    Private Shared m_logger As New FileLogger
-    Private Shared m_linefeed As String = ""
+    Private m_logger As New FileLogger
+    Private m_linefeed As String = ""
     Private mapBackColor As Int32 = RGB(255, 255, 255) 'White
 
 #End Region
@@ -109,8 +109,7 @@ Partial Public Class Mapping
         Try
             'Release Command Object
             If Not m_AIMSConnector Is Nothing Then
-                ' The connector is Shared, so the previous COM object is released before it is
-                ' replaced.
+                ' A connector made earlier on this instance is released before it is replaced.
                 System.Runtime.InteropServices.Marshal.ReleaseComObject(m_AIMSConnector)
             End If
 
@@ -136,9 +135,8 @@ Partial Public Class Mapping
         Try
             copyright_text_acetate_layer.Visible = True
             copyright_text = New TextObject
-            ' The label depends on the server's short date format, and only its last character is
-            ' appended.
-            copyright_text.Label = "(C) 2002-" & Right(Format(Now, "Short Date"), 1) & " www.mapreports.example"
+            ' The label ends with the current four-digit year.
+            copyright_text.Label = "(C) 2002-" & Format(Now, "yyyy") & " www.mapreports.example"
             ' This layer gets no name, so the removals by name never remove it.
             _layers.Add(copyright_text_acetate_layer)
 
@@ -395,7 +393,7 @@ Partial Public Class Mapping
                 If p_landscape = True Then 'Landscape Orientation
                     'Main
                     m_main_height = 1504
-                    m_main_width = 2455
+                    m_main_width = 2368
                     m_main_x = 185
                     m_main_y = 65
                     'Overview
@@ -404,7 +402,7 @@ Partial Public Class Mapping
                     m_overview_x = 15
                     m_overview_y = 65
                     'Legend
-                    m_legend_height = 1600
+                    m_legend_height = 1329
                     m_legend_width = 155
                     m_legend_x = 15
                     m_legend_y = 240
@@ -668,8 +666,8 @@ Partial Public Class Mapping
     End Sub
 
     ''' <summary>
-    ''' Every value lands in a Shared field, so a key left out of one call's configuration keeps the
-    ''' value from an earlier call.
+    ''' Every value lands in a field of this instance, so a key left out of one call's configuration
+    ''' keeps the value from an earlier call on the same Mapping.
     ''' </summary>
     Private Sub EX_Map_Config(ByVal in_map_config As String)
 
@@ -850,7 +848,7 @@ Partial Public Class Mapping
             ov_map.Height = CType(m_overview_height, Integer)
             ov_map.Width = CType(m_overview_width, Integer)
             ov_map.Refresh()
-            Reset_Acetate_Layer(_acetate_layer, layers)
+            Reset_Acetate_Layer(m_ov_lyr, layers)
             out_map_url = ov_map.GetImageAsUrl
 
             'Release Object
@@ -950,8 +948,7 @@ Partial Public Class Mapping
             End If
 
             ' Zooms to the configured extent only when m_min_x and m_max_x are nonzero. Otherwise
-            ' the map keeps the extent it already has. Because the fields are Shared, an extent
-            ' from an earlier call can still pass this test.
+            ' the map keeps the extent it already has.
             If m_min_x <> 0 And m_max_x <> 0 And m_max_x <> 0 And m_max_x <> 0 Then
                 mEnvelope.XMin = m_min_x
                 mEnvelope.XMax = m_max_x
@@ -1006,8 +1003,8 @@ Partial Public Class Mapping
             mLegend = Nothing
             mMap_Main = Nothing
             mMap_Overview = Nothing
-            ' Shared map and connector fields are set to Nothing after every call, whether or not
-            ' it succeeded.
+            ' The map and connector fields are set to Nothing after every call, whether or not it
+            ' succeeded.
             m_main_map = Nothing
             m_overview_map = Nothing
             m_AIMSConnector = Nothing

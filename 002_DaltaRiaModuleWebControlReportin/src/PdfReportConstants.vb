@@ -27,10 +27,10 @@ Friend Module PdfReportConstants
     Friend Const B_SIZE_LAND_WIDTH = 1224
     Friend Const B_SIZE_LAND_HEIGHT = 792
 
-    Friend Const E_SIZE_PORT_WIDTH = 2592
-    Friend Const E_SIZE_PORT_HEIGHT = 1728
-    Friend Const E_SIZE_LAND_WIDTH = 1728
-    Friend Const E_SIZE_LAND_HEIGHT = 2592
+    Friend Const E_SIZE_PORT_WIDTH = 1728
+    Friend Const E_SIZE_PORT_HEIGHT = 2592
+    Friend Const E_SIZE_LAND_WIDTH = 2592
+    Friend Const E_SIZE_LAND_HEIGHT = 1728
 #End Region
 
 #Region " PDF Margin Constants "
@@ -201,11 +201,11 @@ Friend Module PdfReportConstants
     Friend Const PDFPAGE_LAND_24X36_LEG_X As Integer = 15
     Friend Const PDFPAGE_LAND_24X36_LEG_Y As Integer = 240
     Friend Const PDFPAGE_LAND_24X36_LEG_WID As Integer = 155
-    Friend Const PDFPAGE_LAND_24X36_LEG_HGHT As Integer = 1600
+    Friend Const PDFPAGE_LAND_24X36_LEG_HGHT As Integer = 1329
 
     Friend Const PDFPAGE_LAND_24X36_MAP_X As Integer = 185
     Friend Const PDFPAGE_LAND_24X36_MAP_Y As Integer = 65
-    Friend Const PDFPAGE_LAND_24X36_MAP_WID As Integer = 2455
+    Friend Const PDFPAGE_LAND_24X36_MAP_WID As Integer = 2368
     Friend Const PDFPAGE_LAND_24X36_MAP_HGHT As Integer = 1504
 #Region "PDF FONT PROPERTIES"
 

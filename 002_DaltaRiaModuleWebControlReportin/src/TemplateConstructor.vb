@@ -15,10 +15,10 @@ Imports DaltaRia.Framework.Common.Constants
 Public Class TemplateConstructor
 
 
-    Private Shared m_logger As New Framework.Common.Logging.FileLogger
+    Private m_logger As New Framework.Common.Logging.FileLogger
 
-    Private Shared m_template_file As String = ""
-    Private Shared m_pdf_output_dir As String = ""
+    Private m_template_file As String = ""
+    Private m_pdf_output_dir As String = ""
 
     'Added 5/10/2006
     Private Const m_pagesize_key As String = "page_size"
@@ -42,53 +42,58 @@ Public Class TemplateConstructor
     Private Const m_pdf_height As Double = 0
 
     ''' <summary>
-    ''' Every field in this class is Shared, so all instances read and write the same document,
-    ''' page, cursor and counters. Activate's Cleanup clears the document, dataset, field hash and
-    ''' page after each save.
+    ''' The control whose settings (report type, criteria, fonts and colours) the report draws with.
     ''' </summary>
-    Private Shared m_doc As PdfDocument
-    Private Shared m_page_layout As PageOrientation = 0
+    Friend WCConfig As WCConfig
+
+    ''' <summary>
+    ''' Every field belongs to the instance, so each report has its own document, page, cursor and
+    ''' counters. Activate's Cleanup clears the document, dataset, field hash and page after each
+    ''' save.
+    ''' </summary>
+    Private m_doc As PdfDocument
+    Private m_page_layout As PageOrientation = 0
     ''' <summary>
     ''' 104 is the letter value of enpage_pagesize, the same size CalcPageSize falls back to for any
     ''' unknown code.
     ''' </summary>
-    Private Shared m_page_size As PageSize = 104
-    Private Shared m_edge_rounding As Double = 15
-    Private Shared m_DF_Hash As New Hashtable
-    Private Shared m_Dataset As DataSet
-    Private Shared m_Page As New PdfPage
-    Private Shared m_XBrushes As XBrushes
-    Private Shared m_HdrFont As XFont
-    Private Shared m_DF As String = ""
-    Private Shared m_page_width As Integer = 0
-    Private Shared m_page_height As Integer = 0
-    Private Shared m_page_max_height As Integer = 0
-    Private Shared m_image_data_list As String = ""
-    Private Shared m_cur_pos As Integer = 0
-    Private Shared m_page_count As Integer = 0
-    Private Shared m_page_adjust As Integer = 0
-    Private Shared m_XPen As XPen
+    Private m_page_size As PageSize = 104
+    Private m_edge_rounding As Double = 15
+    Private m_DF_Hash As New Hashtable
+    Private m_Dataset As DataSet
+    Private m_Page As New PdfPage
+    Private m_XBrushes As XBrushes
+    Private m_HdrFont As XFont
+    Private m_DF As String = ""
+    Private m_page_width As Integer = 0
+    Private m_page_height As Integer = 0
+    Private m_page_max_height As Integer = 0
+    Private m_image_data_list As String = ""
+    Private m_cur_pos As Integer = 0
+    Private m_page_count As Integer = 0
+    Private m_page_adjust As Integer = 0
+    Private m_XPen As XPen
     ''' <summary>
     ''' Height of the title tab on image boxes. The white panel starts this far below the top of the
     ''' rounded frame.
     ''' </summary>
-    Private Shared m_tab_offset As Integer = 30
+    Private m_tab_offset As Integer = 30
 
-    Private Shared m_page_name As String = ""
+    Private m_page_name As String = ""
 
-    Private Shared m_client_name As String = ""
-    Private Shared m_report_type As Integer = 0
-    Private Shared m_debug As Integer = 0
-    Private Shared m_log_source As String = ""
-    Private Shared m_map_title As String = ""
-    Private Shared m_copyright As String = "(C) 2002-" & Right(Format(Now, "Short Date"), 1) & " Sample Mapping (Sample Software, Inc.) - (555)010-0199"
+    Private m_client_name As String = ""
+    Private m_report_type As Integer = 0
+    Private m_debug As Integer = 0
+    Private m_log_source As String = ""
+    Private m_map_title As String = ""
+    Private m_copyright As String = "(C) 2002-" & Format(Now, "yyyy") & " Sample Mapping (Sample Software, Inc.) - (555)010-0199"
 
-    Private Shared g_ErrMsg As String = ""
-    Private Shared g_Client As String = ""
-    Private Shared g_CRLF As String = ""
+    Private g_ErrMsg As String = ""
+    Private g_Client As String = ""
+    Private g_CRLF As String = ""
 
-    Private Shared m_copyright_bottom_offset As Integer = 16
-    Private Shared m_copyright_left_offset As Integer = 15
+    Private m_copyright_bottom_offset As Integer = 16
+    Private m_copyright_left_offset As Integer = 15
 
     Public Enum enpage_pagesize
         size_letter_85x11 = 104
@@ -128,7 +133,7 @@ Public Class TemplateConstructor
 #Region " Public Properties "
 
     ''' <summary>
-    ''' These Friend properties are typed Object but write the Shared fields, so every value is
+    ''' These Friend properties are typed Object but write typed fields, so every value is
     ''' converted to the field's type on assignment. Image_Data_List and Data_Fields hold the
     ''' delimited strings parsed by Box_Image and Parse_Data_Fields. Debug_On must be 1 for the
     ''' level 5 debug log lines.
@@ -231,7 +236,7 @@ Public Class TemplateConstructor
 #Region "Reports"
 
     ''' <summary>
-    ''' Entry point. It creates the shared document, lets the selected report add pages to it, then
+    ''' Entry point. It creates the report's document, lets the selected report add pages to it, then
     ''' saves it and returns the full output path. On any exception it logs the error and returns
     ''' Nothing.
     ''' </summary>
@@ -342,9 +347,10 @@ Public Class TemplateConstructor
         Dim _cur_xmlkey As String = ""
         Dim _cur_xmlvals As String = ""
         Dim _cur_xmlfmt As String = ""
+        Dim xmlr As System.Xml.XmlTextReader = Nothing
 
         Try
-            Dim xmlr As New System.Xml.XmlTextReader(FilePath)
+            xmlr = New System.Xml.XmlTextReader(FilePath)
             ' With no resolver, external DTDs and entities in the template are not fetched.
             xmlr.XmlResolver = Nothing
             xmlr.WhitespaceHandling = System.Xml.WhitespaceHandling.None
@@ -406,6 +412,9 @@ Public Class TemplateConstructor
             g_CRLF = TextConstants.CRLF.ToString
             g_ErrMsg = "CLIENT: " & g_Client & g_CRLF & "MESSAGE: " & ex.Message & g_CRLF & "SOURCE: " & ex.Source & g_CRLF & "STACK_TRACE: " & ex.StackTrace
             m_logger.WriteLog(g_ErrMsg, m_log_source, 1)
+        Finally
+            ' A template that fails to load is closed too.
+            If Not xmlr Is Nothing Then xmlr.Close()
         End Try
     End Function
 
@@ -842,14 +851,14 @@ Public Class TemplateConstructor
             ' Every page gets its own top-level outline entry in blue.
             c_bookMark = _doc.Outlines.Add(_bookmark, _page, True, PdfOutlineStyle.Regular, XColors.Blue)
 
-            ' Reassigning the ByRef _gfx moves all later drawing by the caller onto the new page.
-            _gfx = XGraphics.FromPdfPage(_page)
             ' Width and height are set in points from the values CalcPageSize produced, not from
-            ' the page's default size.
+            ' the page's default size, before the page's graphics are made.
             m_PdfVersion.Point() = _page_width
             _doc.Pages(_page_count).Width = m_PdfVersion
             m_PdfVersion.Point() = _page_height
             _doc.Pages(_page_count).Height = m_PdfVersion
+            ' Reassigning the ByRef _gfx moves all later drawing by the caller onto the new page.
+            _gfx = XGraphics.FromPdfPage(_page)
 
 
             If m_debug = 1 Then
@@ -882,8 +891,8 @@ Public Class TemplateConstructor
             _landscape = True
         End If
 
-        ' Letter 8.5 x 11 in is 612 x 792 points and B size 11 x 17 in is 792 x 1224 points,
-        ' swapped for landscape.
+        ' Letter 8.5 x 11 in is 612 x 792 points, B size 11 x 17 in is 792 x 1224 points and
+        ' E size 24 x 36 in is 1728 x 2592 points, swapped for landscape.
         Select Case pg_size
             Case enpage_pagesize.size_letter_85x11
                 If _landscape Then
@@ -903,11 +912,11 @@ Public Class TemplateConstructor
                 End If
             Case enpage_pagesize.size_e_size_24x36
                 If _landscape Then
-                    m_page_width = (24 * 72)
-                    m_page_height = (36 * 72)
-                Else
                     m_page_width = (36 * 72)
                     m_page_height = (24 * 72)
+                Else
+                    m_page_width = (24 * 72)
+                    m_page_height = (36 * 72)
                 End If
             ' Any unknown size code falls back to letter.
             Case Else
@@ -1308,6 +1317,9 @@ Public Class TemplateConstructor
                 Else
                     gfx.DrawImage(_pic, _xvalue + _img_inset, _yvalue + m_tab_offset + _img_inset, _imgwdt - _img_inset * 2, _imghgt - _img_inset * 2)
                 End If
+                ' The page holds its own copy of the picture, so the file is let go here.
+                _pic.Dispose()
+                _pic = Nothing
 
             Next
 
@@ -1321,6 +1333,7 @@ Public Class TemplateConstructor
             _imglist = Nothing
             _imgarr = Nothing
             _imgsize = Nothing
+            If Not _pic Is Nothing Then _pic.Dispose()
             _pic = Nothing
             _rect = Nothing
             _linbrush = Nothing
@@ -1538,7 +1551,9 @@ Public Class TemplateConstructor
                                 m_cur_pos = 80
                             End If
 
-                            gfx.DrawString(_data_val, _mtitle_font, _borderfont, _xvalue, _yvalue)
+                            ' The heading sits 5 points above its underline, on the page the
+                            ' underline is drawn on.
+                            gfx.DrawString(_data_val, _mtitle_font, _borderfont, _xvalue, m_cur_pos - 5)
                             Build_Line(_Dpen, _boxhash, gfx, m_cur_pos, m_page_width, 40, 100, 0)
 
                             m_cur_pos += 5
@@ -1573,7 +1588,7 @@ Public Class TemplateConstructor
                                 Dim _datasethead_rect As New XRect(_rect_x, _rect_y, _rect_width, _rect_height)
                                 _rect = _datasethead_rect
                                 _pen = New XPen(XColor.FromName(WCConfig._m_box_mod_bdr_color), 2)
-                                gfx.DrawRoundedRectangle(_pen, New XSolidBrush(XColor.FromName(WCConfig._m_box_mod_color)), _rect_x, _rect_y + 25, m_page_width, m_page_height - 60, 15, 15)
+                                gfx.DrawRoundedRectangle(_pen, New XSolidBrush(XColor.FromName(WCConfig._m_box_mod_color)), _rect_x + 10, _rect_y + 25, m_page_width - 20, m_page_height - 60, 15, 15)
                                 gfx.DrawRectangle(_pen, XBrushes.White, _rect_x + 10, _rect_y + 55, m_page_width - 20, m_page_height - 80)
                                 tablefont = New XFont(WCConfig._m_box_mod_font, CDbl("12"), XFontStyle.Regular)
                                 _data = New XSolidBrush(XColor.FromName(WCConfig._m_box_mod_font_color))
@@ -1616,7 +1631,7 @@ Public Class TemplateConstructor
                                     m_cur_pos = 80
                                 End If
 
-                                gfx.DrawString(_data_val, _mtitle_font, _borderfont, _xvalue, _yvalue)
+                                gfx.DrawString(_data_val, _mtitle_font, _borderfont, _xvalue, m_cur_pos - 5)
                                 Build_Line(_Dpen, _boxhash, gfx, m_cur_pos, m_page_width, 40, 100, 0)
 
                                 m_cur_pos += 5
@@ -2327,7 +2342,7 @@ Public Class TemplateConstructor
     End Sub
 
     ''' <summary>
-    ''' Drops the shared document, dataset, field hash and page so no state carries into the next
+    ''' Drops the report's document, dataset, field hash and page so no state carries into the next
     ''' Activate.
     ''' </summary>
     Private Sub Cleanup()

@@ -13,8 +13,8 @@ Imports aims
 #End Region
 
 ''' <summary>
-''' Every setting of this web control is a Shared field, so there is one copy per application
-''' domain. Each instance and each request reads whatever value any instance set last.
+''' Every setting of this web control is a field of the instance, so each page request keeps its
+''' own settings, and the report it builds reads them through TemplateConstructor.WCConfig.
 ''' </summary>
 <DefaultProperty("Text"), ToolboxData("<{0}:GPWC_Reports runat=server></{0}:GPWC_Reports>")> _
 Public Class WCConfig
@@ -26,79 +26,80 @@ Public Class WCConfig
     ''' With the defaults of 0, orientation gives the stacked layout and size falls through to
     ''' page code 104.
     ''' </summary>
-    Private Shared _m_page_orientation As Integer
-    Private Shared _m_page_size As Integer
-    Private Shared _m_SQL As String = ""
-    Private Shared _m_image_list As String = ""
-    Private Shared _m_datafields As String = ""
-    Private Shared _m_template_path As String = ""
-    Private Shared _m_template_type As String = ""
-    Private Shared _m_report_title As String = "[Report Title]"
-    Private Shared _m_sql_conn_string As String = ""
-    Private Shared _m_client_name As String = ""
-    Private Shared _m_output_directory As String = ""
-    Private Shared _m_map_title As String = ""
-    Private Shared _m_xml_path As String = ""
+    Private _m_page_orientation As Integer
+    Private _m_page_size As Integer
+    Private _m_SQL As String = ""
+    Private _m_image_list As String = ""
+    Private _m_image_config As String = ""
+    Private _m_datafields As String = ""
+    Private _m_template_path As String = ""
+    Private _m_template_type As String = ""
+    Private _m_report_title As String = "[Report Title]"
+    Private _m_sql_conn_string As String = ""
+    Private _m_client_name As String = ""
+    Private _m_output_directory As String = ""
+    Private _m_map_title As String = ""
+    Private _m_xml_path As String = ""
 
     ''' <summary>
     ''' A value of 1 also forces the page settings at the start of EX_Report. Any nonzero value
     ''' enables the SQL data source.
     ''' </summary>
-    Friend Shared _m_report_type As Integer = 0 '(0 = basic; 1 = comparison)
-    Friend Shared _m_report_criteria As String = ""
+    Friend _m_report_type As Integer = 0 '(0 = basic; 1 = comparison)
+    Friend _m_report_criteria As String = ""
 
-    Friend Shared _m_rpt_hdr_font As String = "Arial"
-    Friend Shared _m_rpt_hdr_font_color As String = "DarkBlue"
-    Friend Shared _m_box_mod_bdr_color As String = "DarkSlateBlue"
-    Friend Shared _m_box_mod_color As String = "LightSteelBlue"
-    Friend Shared _m_box_mod_font As String = "Arial Black"
-    Friend Shared _m_box_mod_font_color As String = "DarkSlateBlue"
-    Friend Shared _m_rpt_chart_color1 As String = "LightGray"
-    Friend Shared _m_rpt_chart_color2 As String = "White"
+    Friend _m_rpt_hdr_font As String = "Arial"
+    Friend _m_rpt_hdr_font_color As String = "DarkBlue"
+    Friend _m_box_mod_bdr_color As String = "DarkSlateBlue"
+    Friend _m_box_mod_color As String = "LightSteelBlue"
+    Friend _m_box_mod_font As String = "Arial Black"
+    Friend _m_box_mod_font_color As String = "DarkSlateBlue"
+    Friend _m_rpt_chart_color1 As String = "LightGray"
+    Friend _m_rpt_chart_color2 As String = "White"
 
-    Private Shared _m_map_service_main As String = ""
-    Private Shared _m_map_service_lg As String = ""
-    Private Shared _m_map_service_ov As String = ""
-    Private Shared _m_map_custom_cfg As String = ""
+    Private _m_map_service_main As String = ""
+    Private _m_map_service_lg As String = ""
+    Private _m_map_service_ov As String = ""
+    Private _m_map_custom_cfg As String = ""
 
-    Private Shared _m_map_server_name As String = "'"
-    Private Shared _m_map_scale As String = ""
-    Private Shared _m_min_x As Integer = 0
-    Private Shared _m_max_x As Integer = 0
-    Private Shared _m_min_y As Integer = 0
-    Private Shared _m_max_y As Integer = 0
+    Private _m_map_server_name As String = "'"
+    Private _m_map_scale As String = ""
+    Private _m_min_x As Integer = 0
+    Private _m_max_x As Integer = 0
+    Private _m_min_y As Integer = 0
+    Private _m_max_y As Integer = 0
 
-    Private Shared _m_debug As Integer = 0
-    Private Shared _m_log_source As String = ""
+    Private _m_debug As Integer = 0
+    Private _m_log_source As String = ""
 
-    Private Shared m_error_desc As String = ""
-    Private Shared m_client_name As String = ""
-    Private Shared m_linefeed As String = ""
-    Private Shared m_log_source As String = ""
-    Private Shared m_logger As New FileLogger
+    Private m_error_desc As String = ""
+    Private m_client_name As String = ""
+    Private m_linefeed As String = ""
+    Private m_log_source As String = ""
+    Private m_logger As New FileLogger
 
-    Private Shared m_legend_height As Double = 0
-    Private Shared m_legend_width As Double = 0
-    Private Shared m_legend_x As Double = 0
-    Private Shared m_legend_y As Double = 0
+    Private m_legend_height As Double = 0
+    Private m_legend_width As Double = 0
+    Private m_legend_x As Double = 0
+    Private m_legend_y As Double = 0
 
-    Private Shared m_overview_height As Double = 0
-    Private Shared m_overview_width As Double = 0
-    Private Shared m_overview_x As Double = 0
-    Private Shared m_overview_y As Double = 0
+    Private m_overview_height As Double = 0
+    Private m_overview_width As Double = 0
+    Private m_overview_x As Double = 0
+    Private m_overview_y As Double = 0
 
-    Private Shared m_main_height As Double = 0
-    Private Shared m_main_width As Double = 0
-    Private Shared m_main_x As Double = 0
-    Private Shared m_main_y As Double = 0
+    Private m_main_height As Double = 0
+    Private m_main_width As Double = 0
+    Private m_main_x As Double = 0
+    Private m_main_y As Double = 0
 
-    Private Shared m_map_ov_fname As String = ""
-    Private Shared m_map_main_fname As String = ""
-    Private Shared m_map_legend_fname As String = ""
+    Private m_map_ov_fname As String = ""
+    Private m_map_main_fname As String = ""
+    Private m_map_legend_fname As String = ""
 
-    Private Shared _m_map_lg_font As String = "Tahoma"
-    Private Shared _m_map_lg_lyr_font_size As String = "8"
-    Private Shared _m_map_lg_val_font_size As String = "7"
+    Private _m_map_lg_font As String = "Tahoma"
+    Private _m_map_lg_lyr_font_size As String = "8"
+    Private _m_map_lg_val_font_size As String = "7"
 
 #End Region
 
@@ -149,12 +150,13 @@ Public Class WCConfig
             'reset for basic report 
             If _m_report_type = 1 Then
                 ' Report type 1 forces orientation 0 and size 1 (page code 104) by overwriting
-                ' the Shared settings. The change stays in effect for later calls until
+                ' the control's settings. The change stays in effect for later calls until
                 ' Page_Orientation and Page_Size are set again.
                 _m_page_orientation = 0
                 _m_page_size = 1
             End If
 
+            w_template.WCConfig = Me
             w_template.Client_Name = _m_client_name
             w_template.Map_Title = _m_map_title
             w_template.Data_Fields = _m_datafields
@@ -169,15 +171,13 @@ Public Class WCConfig
             w_map_config = EX_Map_Configuration()
 
 
-            ' A nonempty image list skips map generation. CLC_Image_Settings below rewrites
-            ' _m_image_list, and the field is Shared. After the first report, later calls on
-            ' any instance take this branch unless Image_Config is set to an empty string
-            ' again.
-            If Len(_m_image_list) > 0 Then
+            ' A nonempty Image_Config skips map generation. CLC_Image_Settings below writes
+            ' the layout into _m_image_list, so a later call reads the configured list again.
+            If Len(_m_image_config) > 0 Then
                 'split image list array
                 'configure images
                 'build image list to update template
-                w_image_list = _m_image_list.Split(New Char() {"|"c})
+                w_image_list = _m_image_config.Split(New Char() {"|"c})
 
                 ' Entries 0, 1 and 2 are read as main, overview and legend, in that order.
                 ' Fewer than three entries throws, which the Catch below logs, and the
@@ -302,8 +302,8 @@ Public Class WCConfig
     ''' <summary>
     ''' The string arguments are converted implicitly to the Integer parameters below.
     ''' Non-numeric text throws InvalidCastException, which is logged, and the function returns
-    ''' Nothing. As a side effect it rewrites the Shared layout values and _m_image_list,
-    ''' prefixing whatever file names are currently held.
+    ''' Nothing. As a side effect it rewrites the layout values and _m_image_list, with
+    ''' whatever file names are currently held.
     ''' </summary>
     Public Function EX_CalcPageSize(ByVal in_page_orientation As String, ByVal in_page_size As String) As String
         Dim w_template As New TemplateConstructor
@@ -383,7 +383,7 @@ Public Class WCConfig
 #Region "      CLC_Image_Settings  "
 
     ''' <summary>
-    ''' Sets the Shared sizes and positions for the three images, then serializes them into
+    ''' Sets the sizes and positions for the three images, then serializes them into
     ''' _m_image_list. Orientation 1 puts overview and legend in a column 155 wide at x 15, with
     ''' the main map at x 185 (15 + 155 + 15 gap). Any other orientation puts overview and
     ''' legend side by side at y 65, with the main map below at y 245 (65 + 130 + 50).
@@ -480,14 +480,14 @@ Public Class WCConfig
                     m_legend_y = 65
                 End If
 
-            ' For page code 115 both orientations use the column layout. Only the main map's
-            ' width and height swap (2455 x 1504 against 1504 x 2455), and the legend grows
-            ' from 1600 to 1800.
+            ' For page code 115 both orientations use the column layout. The landscape map is
+            ' 2368 x 1504, ending 39 points inside the 2592-wide sheet, with the legend's bottom
+            ' level with it; the portrait map is 1504 x 2455, with a legend 1800 high.
             Case 115
                 If w_ortvalue = True Then
                     'MAIN
                     m_main_height = 1504
-                    m_main_width = 2455
+                    m_main_width = 2368
                     m_main_x = 185
                     m_main_y = 65
 
@@ -498,7 +498,7 @@ Public Class WCConfig
                     m_overview_y = 65
 
                     'LEGEND
-                    m_legend_height = 1600
+                    m_legend_height = 1329
                     m_legend_width = 155
                     m_legend_x = 15
                     m_legend_y = 240
@@ -568,11 +568,11 @@ Public Class WCConfig
         End Select
 
         'Prepend output directory to map names
-        m_map_ov_fname = _m_output_directory & "\" & m_map_ov_fname
-        ' Each name must already be a bare file name. An empty Output_Directory leaves a
-        ' leading backslash on all three paths.
-        m_map_main_fname = _m_output_directory & "\" & m_map_main_fname
-        m_map_legend_fname = _m_output_directory & "\" & m_map_legend_fname
+        Dim w_ov_path As String = _m_output_directory & "\" & m_map_ov_fname
+        ' Each name must already be a bare file name, and stays one. An empty
+        ' Output_Directory leaves a leading backslash on all three paths.
+        Dim w_main_path As String = _m_output_directory & "\" & m_map_main_fname
+        Dim w_legend_path As String = _m_output_directory & "\" & m_map_legend_fname
 
         'Write Image Config String
         _m_image_list = ""
@@ -581,21 +581,21 @@ Public Class WCConfig
         ' page 104 with orientation 1 and output directory "out" gives "Overview
         ' Map^out\ov.png^155$130^LT^5^15$65". The sizes are whole numbers, so CType produces
         ' no decimal separator.
-        _m_image_list = "Overview Map^" & m_map_ov_fname
+        _m_image_list = "Overview Map^" & w_ov_path
         _m_image_list = _m_image_list & "^" & CType(m_overview_width, String)
         _m_image_list = _m_image_list & "$" & CType(m_overview_height, String)
         _m_image_list = _m_image_list & "^LT^5"
         _m_image_list = _m_image_list & "^" & CType(m_overview_x, String)
         _m_image_list = _m_image_list & "$" & CType(m_overview_y, String)
 
-        _m_image_list = _m_image_list & "|Legend^" & m_map_legend_fname
+        _m_image_list = _m_image_list & "|Legend^" & w_legend_path
         _m_image_list = _m_image_list & "^" & CType(m_legend_width, String)
         _m_image_list = _m_image_list & "$" & CType(m_legend_height, String)
         _m_image_list = _m_image_list & "^LT^5"
         _m_image_list = _m_image_list & "^" & CType(m_legend_x, String)
         _m_image_list = _m_image_list & "$" & CType(m_legend_y, String)
 
-        _m_image_list = _m_image_list & "|Map Display^" & m_map_main_fname
+        _m_image_list = _m_image_list & "|Map Display^" & w_main_path
         _m_image_list = _m_image_list & "^" & CType(m_main_width, String)
         _m_image_list = _m_image_list & "$" & CType(m_main_height, String)
         _m_image_list = _m_image_list & "^LT^5"
@@ -895,9 +895,9 @@ Public Property Image_Config() As String
         Get
         End Get
         Set(ByVal Value As String)
-            ' Every EX_Report and EX_CalcPageSize call overwrites this with the generated
-            ' layout list.
-            _m_image_list = Value
+            ' The image files, main|overview|legend. EX_Report and EX_CalcPageSize leave it as
+            ' it is and write the layout list they make into _m_image_list.
+            _m_image_config = Value
         End Set
     End Property
     <Bindable(True), DefaultValue(""), Category("Appearance")> _

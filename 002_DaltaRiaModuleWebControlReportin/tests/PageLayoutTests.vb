@@ -19,6 +19,7 @@ Public Class PageLayoutTests
     <Theory>
     <InlineData("1", "2", "Legend^155$480^LT^5^15$240", "Map Display^1000$655^LT^5^185$65")>
     <InlineData("0", "3", "Legend^155$1800^LT^5^15$240", "Map Display^1504$2455^LT^5^185$65")>
+    <InlineData("1", "3", "Legend^155$1329^LT^5^15$240", "Map Display^2368$1504^LT^5^185$65")>
     <InlineData("1", "7", "Legend^155$300^LT^5^15$240", "Map Display^580$475^LT^5^185$65")>
     Public Sub EachSizeAndOrientationHasItsOwnLayout(ByVal orientation As String, ByVal size As String, ByVal legend As String, ByVal map As String)
         Assert.Equal({"Overview Map^155$130^LT^5^15$65", legend, map}, Layout(orientation, size))

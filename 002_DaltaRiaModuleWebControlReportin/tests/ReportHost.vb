@@ -45,9 +45,9 @@ Friend Module ReportHost
         Return control
     End Function
 
-    Friend Function WriteImage(ByVal folder As String, ByVal name As String) As String
+    Friend Function WriteImage(ByVal folder As String, ByVal name As String, Optional ByVal width As Integer = 120) As String
         Dim file As String = Path.Combine(folder, name)
-        Using image As New Drawing.Bitmap(120, 80)
+        Using image As New Drawing.Bitmap(width, 80)
             Drawing.Graphics.FromImage(image).Clear(Drawing.Color.SeaGreen)
             image.Save(file, Drawing.Imaging.ImageFormat.Png)
         End Using

@@ -5,7 +5,7 @@ Public Class ReportTests
     Private Const Criteria As String = "Search Type^Address|Search Value^100 Main St|Crime Types^'Assault','Theft'|Distance^500 feet|Period^30"
 
     Private Shared Function ThreeImages(ByVal folder As String) As String
-        Return WriteImage(folder, "main.png") & "|" & WriteImage(folder, "ov.png") & "|" & WriteImage(folder, "legend.png")
+        Return WriteImage(folder, "main.png", 160) & "|" & WriteImage(folder, "ov.png") & "|" & WriteImage(folder, "legend.png", 140)
     End Function
 
     <Fact>
@@ -51,6 +51,51 @@ Public Class ReportTests
             Assert.Contains(text, pages(3))
         Next
         Assert.Contains("Vandalism", pages(4))
+    End Sub
+
+    <Fact>
+    Public Sub ALaterReportOrLayoutOfTheSameControlUsesTheConfiguredImages()
+        Dim folder As String = NewFolder()
+        Dim control As WCConfig = NewReport(0, folder)
+        control.Image_Config = ThreeImages(folder)
+        Dim first As String() = ImageSizes(control.EX_Report(Nothing))
+
+        Assert.Equal(3, first.Length)
+        Assert.Equal(first, ImageSizes(control.EX_Report(Nothing)))
+        Assert.Equal(folder & "\ov.png", control.EX_CalcPageSize("0", "1").Split("^"c)(1))
+    End Sub
+
+    <Fact>
+    Public Sub ALandscapeESizePageIsWiderThanTall()
+        Dim folder As String = NewFolder()
+        Dim control As WCConfig = NewReport(0, folder)
+        control.Page_Orientation = "1"
+        control.Page_Size = "3"
+        control.Image_Config = ThreeImages(folder)
+
+        Dim page As PdfSharp.Pdf.PdfPage = PdfSharp.Pdf.IO.PdfReader.Open(control.EX_Report(Nothing).Replace("\", "/"), PdfSharp.Pdf.IO.PdfDocumentOpenMode.Import).Pages(0)
+
+        Assert.Equal({2592.0, 1718.0}, {page.Width.Point, page.Height.Point})
+    End Sub
+
+    <Fact>
+    Public Sub EachControlKeepsItsOwnSettingsAndReportsCanBeMadeAtOnce()
+        Dim folders As String() = {NewFolder(), NewFolder()}
+        Dim controls As WCConfig() = {NewReport(1, folders(0)), NewReport(0, folders(1))}
+        controls(0).Image_Config = ThreeImages(folders(0))
+        controls(0).Report_Criteria = Criteria
+        controls(0).XML_Path = SampleCrimes
+        controls(0).DataFields_Config = CrimeFields
+        controls(1).Image_Config = ThreeImages(folders(1))
+        controls(1).Client_Name = "Other County"
+
+        Dim reports As String() = New String(1) {}
+        Threading.Tasks.Parallel.For(0, 2, Sub(i) reports(i) = controls(i).EX_Report(Nothing))
+
+        Assert.Equal(folders, reports.Select(Function(report) Path.GetDirectoryName(report.Replace("\", "/"))))
+        Assert.Equal(5, PageTexts(reports(0)).Length)
+        Assert.Contains("Sample County", PageTexts(reports(0))(0))
+        Assert.Contains("Other County", Assert.Single(PageTexts(reports(1))))
     End Sub
 
     <Fact>

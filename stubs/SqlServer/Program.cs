@@ -7,8 +7,8 @@
  * or as an ERROR token. Columns are typed from their declared types: int, smallint, tinyint,
  * bigint, bit, float/real/decimal, date/time and the rest as nvarchar. "CREATE PROCEDURE name
  * @a type, ... AS <select>" is kept, and a batch that names a procedure, with positional arguments
- * and then named ones, runs its select with them bound as parameters. The files named on the command line
- * are run at start, batch by batch between GO lines.
+ * and then named ones, runs its select with them bound as parameters. The files named on the
+ * command line are run at start, batch by batch between GO lines.
  */
 using System;
 using System.Collections.Generic;

@@ -1003,8 +1003,9 @@ Partial Public Class Mapping
             mLegend = Nothing
             mMap_Main = Nothing
             mMap_Overview = Nothing
-            ' The map and connector fields are set to Nothing after every call, whether or not it
-            ' succeeded.
+            ' The map and connector fields are released and set to Nothing after every call,
+            ' whether or not it succeeded.
+            Dispose()
             m_main_map = Nothing
             m_overview_map = Nothing
             m_AIMSConnector = Nothing

@@ -33,27 +33,19 @@ namespace DaltaRia.Framework.Common.Text
         {
             //**********
             //Establish result string
-            int iToken;
             string sReturn;
             string sYear    , sMonth   , sDay    , sHour, sMinute,
                    sSecond  , sMilli;
 
             // Each part is converted with ToString and checked against its required width before
             // the parts are joined.
-            iToken      = (int)eDateComponent.eYear;
-            sYear       = CheckDateTimeComponentLength(eDateComp: (eDateComponent)iToken, sValue: oDate.Year.ToString());
-            iToken      = (int)eDateComponent.eMonth;
-	        sMonth      = CheckDateTimeComponentLength(eDateComp: (eDateComponent)iToken, sValue: oDate.Month .ToString());
-            iToken      = (int)eDateComponent.eDay;
-	        sDay        = CheckDateTimeComponentLength(eDateComp: (eDateComponent)iToken, sValue: oDate.Day.ToString());
-            iToken      = (int)eDateComponent.eHour;
-	        sHour       = CheckDateTimeComponentLength(eDateComp: (eDateComponent)iToken, sValue: oDate.Hour.ToString());
-            iToken      = (int)eDateComponent.eMinute;
-	        sMinute     = CheckDateTimeComponentLength(eDateComp: (eDateComponent)iToken, sValue: oDate.Minute.ToString());
-            iToken      = (int)eDateComponent.eSecond;
-	        sSecond     = CheckDateTimeComponentLength(eDateComp: (eDateComponent)iToken, sValue: oDate.Second.ToString());
-            iToken      = (int)eDateComponent.eMillisecond;
-	        sMilli      = CheckDateTimeComponentLength(eDateComp: (eDateComponent)iToken, sValue: oDate.Millisecond.ToString());            
+            sYear       = CheckDateTimeComponentLength(eDateComp: eDateComponent.eYear, sValue: oDate.Year.ToString());
+	        sMonth      = CheckDateTimeComponentLength(eDateComp: eDateComponent.eMonth, sValue: oDate.Month .ToString());
+	        sDay        = CheckDateTimeComponentLength(eDateComp: eDateComponent.eDay, sValue: oDate.Day.ToString());
+	        sHour       = CheckDateTimeComponentLength(eDateComp: eDateComponent.eHour, sValue: oDate.Hour.ToString());
+	        sMinute     = CheckDateTimeComponentLength(eDateComp: eDateComponent.eMinute, sValue: oDate.Minute.ToString());
+	        sSecond     = CheckDateTimeComponentLength(eDateComp: eDateComponent.eSecond, sValue: oDate.Second.ToString());
+	        sMilli      = CheckDateTimeComponentLength(eDateComp: eDateComponent.eMillisecond, sValue: oDate.Millisecond.ToString());            
 
             // Example parts: month 3 gives "03", second 9 gives "009" and millisecond 45 gives
             // "045".
@@ -68,20 +60,20 @@ namespace DaltaRia.Framework.Common.Text
             string sFiller  = "";
             int iReqLen, i;
             
-            switch ((int)(eDateComp))
+            switch (eDateComp)
             {
-                case (int)eDateComponent.eYear:
+                case eDateComponent.eYear:
                     iReqLen         = 4;
                     break;
                 // Seconds and milliseconds are padded to three digits.
-                case (int)eDateComponent.eSecond:
-                case (int)eDateComponent.eMillisecond:
+                case eDateComponent.eSecond:
+                case eDateComponent.eMillisecond:
                     iReqLen         = 3;
                     break;
-                case (int)eDateComponent.eMonth:
-                case (int)eDateComponent.eDay:					
-                case (int)eDateComponent.eHour:
-                case (int)eDateComponent.eMinute:
+                case eDateComponent.eMonth:
+                case eDateComponent.eDay:					
+                case eDateComponent.eHour:
+                case eDateComponent.eMinute:
                     iReqLen         = 2;
                     break;
                 default:
@@ -91,7 +83,7 @@ namespace DaltaRia.Framework.Common.Text
 
             // DateTime.Year is always 1 to 9999. Four digits pass unchanged, and a shorter year is
             // padded with zeros: year 1 gives "0001".
-            if ((int)(eDateComp) == (int)eDateComponent.eYear)
+            if (eDateComp == eDateComponent.eYear)
             {
                 switch (sValue.Length)
                 {

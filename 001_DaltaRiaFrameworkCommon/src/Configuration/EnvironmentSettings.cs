@@ -47,7 +47,7 @@ namespace DaltaRia.Framework.Common.Configuration
 			{   //error log formatting
                 // The log text puts each field on its own line with CRLF, and the type 1 passed to
                 // WriteLog is LoggingConstants.ERROR_LOG.
-                g_CRLF      = TextConstants.CRLF.ToString();
+                g_CRLF      = TextConstants.CRLF;
                 g_LogSource = FileLogger.ParseLogValues(LogVals, 0);
                 g_Client    = FileLogger.ParseLogValues(LogVals, 1);
 
@@ -78,7 +78,7 @@ namespace DaltaRia.Framework.Common.Configuration
 			}
 			catch (Exception err)
 			{   //error log formatting
-                g_CRLF      = TextConstants.CRLF.ToString();
+                g_CRLF      = TextConstants.CRLF;
                 // LogVals is expected as "source^client": segment 0 becomes the event log source
                 // and segment 1 the CLIENT line.
                 g_LogSource = FileLogger.ParseLogValues(LogVals, 0);

@@ -48,7 +48,7 @@ namespace DaltaRia.Framework.Common.Configuration
             catch (Exception err)
             {
                 //error log formatting
-                g_CRLF = TextConstants.CRLF.ToString();
+                g_CRLF = TextConstants.CRLF;
                 g_ErrMsg = "CLIENT: " + g_Client + g_CRLF +
                            "MESSAGE: " + err.Message + g_CRLF +
                            "SOURCE: " + err.Source + g_CRLF +
@@ -86,7 +86,7 @@ namespace DaltaRia.Framework.Common.Configuration
             catch (Exception err)
             {
                 //error log formatting
-                g_CRLF = TextConstants.CRLF.ToString();
+                g_CRLF = TextConstants.CRLF;
                 g_ErrMsg = "CLIENT: " + g_Client + g_CRLF +
                            "MESSAGE: " + err.Message + g_CRLF +
                            "SOURCE: " + err.Source + g_CRLF +

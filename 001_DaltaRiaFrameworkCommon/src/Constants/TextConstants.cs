@@ -9,7 +9,7 @@ namespace DaltaRia.Framework.Common.Constants
 	public class TextConstants
 	{
         // text constants
-        public static readonly string CRLF  = '\r'.ToString() + '\n'.ToString();
+        public static readonly string CRLF  = "\r\n";
 
 		public TextConstants()
 		{

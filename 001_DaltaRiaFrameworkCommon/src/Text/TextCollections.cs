@@ -51,7 +51,7 @@ namespace DaltaRia.Framework.Common.Text
                     // With DelimPar '|' and DelimChd '=', "a=1|b=2|c" gives a to 1, b to 2 and c
                     // to "". Text after a second '=' is dropped, and an empty input or a trailing
                     // '|' adds the key "".
-                    sKeyValPair = sRunParse[i].ToString().Split(DelimChd);
+                    sKeyValPair = sRunParse[i].Split(DelimChd);
                     sKeyID = sKeyValPair[0];
                     if (sKeyValPair.Length > 1)
                         sVal = sKeyValPair[1];
@@ -67,7 +67,7 @@ namespace DaltaRia.Framework.Common.Text
             catch (Exception err)
             {
                 //error log formatting
-                g_CRLF          = TextConstants.CRLF.ToString();
+                g_CRLF          = TextConstants.CRLF;
                 // LogVals is read as "source^client" to pick the event source and the CLIENT line.
                 g_LogSource     = FileLogger.ParseLogValues(LogVals, 0);
                 g_Client        = FileLogger.ParseLogValues(LogVals, 1);
@@ -106,7 +106,7 @@ namespace DaltaRia.Framework.Common.Text
                 {
                     // Each item is split the same way as in PairedValues, and repeated keys throw
                     // in the same way.
-                    sKeyValPair = sValParse[i].ToString().Split(DelimChd);
+                    sKeyValPair = sValParse[i].Split(DelimChd);
                     sKeyID = sKeyValPair[0];
                     if (sKeyValPair.Length > 1)
                         sVal = sKeyValPair[1];
@@ -124,7 +124,7 @@ namespace DaltaRia.Framework.Common.Text
             catch (Exception err)
             {
                 //error log formatting
-                g_CRLF          = TextConstants.CRLF.ToString();
+                g_CRLF          = TextConstants.CRLF;
                 g_LogSource     = FileLogger.ParseLogValues(LogVals, 0);
                 g_Client        = FileLogger.ParseLogValues(LogVals, 1);
 
@@ -160,7 +160,7 @@ namespace DaltaRia.Framework.Common.Text
             catch (Exception err)
             {
                 //error log formatting
-                g_CRLF          = TextConstants.CRLF.ToString();
+                g_CRLF          = TextConstants.CRLF;
                 g_LogSource     = FileLogger.ParseLogValues(LogVals, 0);
                 g_Client        = FileLogger.ParseLogValues(LogVals, 1);
 

@@ -39,14 +39,14 @@ namespace DaltaRia.Framework.Common.UserInterface
 			{
 				
 				string[] FieldArray = FieldList.Split('^');
-				string sDataField = FieldArray[0].ToString();
-				string sDataField2 = FieldArray[1].ToString();
+				string sDataField = FieldArray[0];
+				string sDataField2 = FieldArray[1];
 				string sData = "";
 				
 				
 				while (CDR.Read())
 				{
-					sData =CDR.GetString(sDataField.ToString());
+					sData =CDR.GetString(sDataField);
 					
 					if (sData.ToUpper() == Selected.ToUpper())
 					{
@@ -65,7 +65,7 @@ namespace DaltaRia.Framework.Common.UserInterface
 			catch (Exception e)
 			{
 				
-				g_CRLF = TextConstants.CRLF.ToString();
+				g_CRLF = TextConstants.CRLF;
 				g_LogSource = FileLogger.ParseLogValues(LogVals, 0);
 				g_Client = FileLogger.ParseLogValues(LogVals, 1);
 				

@@ -36,7 +36,7 @@ namespace DaltaRia.Framework.Common.UserInterface
 			int i = 0;
 			try
 			{
-				if (ClName.Trim() == "ZalteTro".ToString() && (Request["g"] ?? "").Trim() != "1")
+				if (ClName.Trim() == "ZalteTro" && (Request["g"] ?? "").Trim() != "1")
 				{
 					Response.Redirect("http://gis.county.example/GisApps.htm?abs=1", false);
 					return;
@@ -62,7 +62,7 @@ namespace DaltaRia.Framework.Common.UserInterface
 			catch (Exception exe)
 			{
 
-				g_CRLF = TextConstants.CRLF.ToString();
+				g_CRLF = TextConstants.CRLF;
 				g_ErrMsg = "CLIENT: " + g_Client + g_CRLF + "MESSAGE: " + exe.Message + g_CRLF + "SOURCE: " + exe.Source + g_CRLF + "STACK_TRACE: " + exe.StackTrace;
 				FileLogger.WriteLog(g_ErrMsg, LoggingConstants.LOGSOURCE_VIEWER_CRIMES, 1);
 				Response.End();

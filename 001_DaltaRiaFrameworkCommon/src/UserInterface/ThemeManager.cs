@@ -33,15 +33,15 @@ namespace DaltaRia.Framework.Common.UserInterface
 			CSSItems = CSSItemList.Split('^');
 			
 			sSproc = "sproc_Theme_Get_CSS_Items  @AppName='" + (CSSApp ?? "").Replace("'", "''") + "', @PageName='" + (CSSPage ?? "").Replace("'", "''") + "'";
-			SqlDataReader SQLRdr = DataFunctions.GetDataSet(sSproc.ToString());
+			SqlDataReader SQLRdr = DataFunctions.GetDataSet(sSproc);
 
 			while (SQLRdr.Read())
 			{
 				for (i = 0; i < CSSItems.Length; i++)
 				{
-					if (CSSItems[i].ToString() == SQLRdr.GetValue(0).ToString())
+					if (CSSItems[i] == SQLRdr.GetValue(0).ToString())
 					{
-						hashCSS.Add(CSSItems[i].ToString(), SQLRdr.GetValue(1).ToString());
+						hashCSS.Add(CSSItems[i], SQLRdr.GetValue(1).ToString());
 						
 					}
 				}

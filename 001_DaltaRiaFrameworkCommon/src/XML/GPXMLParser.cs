@@ -45,7 +45,7 @@ namespace DaltaRia.Framework.Common.XML
 						{
 							if (AttrTag.ToLower() == AttrTagKey.ToLower())
 							{
-								m_KeyName = AttrTag.ToString();
+								m_KeyName = AttrTag;
 								m_KeyValue = se.Attribute(DataConstants.XMLSEARCH_VALUE_ATTR);
 
 								if (m_KeyName == null) {m_KeyName = "";}
@@ -71,7 +71,7 @@ namespace DaltaRia.Framework.Common.XML
 
 							if (m_KeyName.ToLower() == AttrTagKey.ToLower())
 							{
-								MatchValue = m_KeyValue.ToString();
+								MatchValue = m_KeyValue;
 
 								m_bStopSearch = true;
 							}

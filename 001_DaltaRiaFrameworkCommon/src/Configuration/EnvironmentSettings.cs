@@ -45,11 +45,10 @@ namespace DaltaRia.Framework.Common.Configuration
 			}
 			catch (Exception err)
 			{   //error log formatting
-                // The log text puts each field on its own line with CRLF, and the type 1 passed to
-                // WriteLog is LoggingConstants.ERROR_LOG.
+                // The log text puts each field on its own line with CRLF.
                 g_CRLF      = TextConstants.CRLF;
-                g_LogSource = FileLogger.ParseLogValues(LogVals, 0);
-                g_Client    = FileLogger.ParseLogValues(LogVals, 1);
+                g_LogSource = FileLogger.ParseLogValues(LogVals, LoggingConstants.EXTERNAL_LOGSOURCE);
+                g_Client    = FileLogger.ParseLogValues(LogVals, LoggingConstants.EXTERNAL_CLIENT);
 
                 g_ErrMsg = "CLIENT: " + g_Client + g_CRLF +
                            "MESSAGE: " + err.Message + g_CRLF +
@@ -57,7 +56,7 @@ namespace DaltaRia.Framework.Common.Configuration
                            "STACK_TRACE: " + err.StackTrace;
 
                 //write to letter log
-                FileLogger.WriteLog(g_ErrMsg, g_LogSource, 1);
+                FileLogger.WriteLog(g_ErrMsg, g_LogSource, LoggingConstants.ERROR_LOG);
 			}
 
 			return hshEnvironment;
@@ -81,8 +80,8 @@ namespace DaltaRia.Framework.Common.Configuration
                 g_CRLF      = TextConstants.CRLF;
                 // LogVals is expected as "source^client": segment 0 becomes the event log source
                 // and segment 1 the CLIENT line.
-                g_LogSource = FileLogger.ParseLogValues(LogVals, 0);
-                g_Client    = FileLogger.ParseLogValues(LogVals, 1);
+                g_LogSource = FileLogger.ParseLogValues(LogVals, LoggingConstants.EXTERNAL_LOGSOURCE);
+                g_Client    = FileLogger.ParseLogValues(LogVals, LoggingConstants.EXTERNAL_CLIENT);
 
                 g_ErrMsg = "CLIENT: " + g_Client + g_CRLF +
                            "MESSAGE: " + err.Message + g_CRLF +
@@ -90,7 +89,7 @@ namespace DaltaRia.Framework.Common.Configuration
                            "STACK_TRACE: " + err.StackTrace;
 
                 //write to letter log
-                FileLogger.WriteLog(g_ErrMsg, g_LogSource, 1);
+                FileLogger.WriteLog(g_ErrMsg, g_LogSource, LoggingConstants.ERROR_LOG);
 			}
 
 			// An unknown key gives null rather than an exception, so callers must check for null.

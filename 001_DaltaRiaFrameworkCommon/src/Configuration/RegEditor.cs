@@ -55,7 +55,7 @@ namespace DaltaRia.Framework.Common.Configuration
                            "STACK_TRACE: " + err.StackTrace;
 
                 //write to letter log
-                FileLogger.WriteLog(g_ErrMsg, LoggingConstants.LOGSOURCE_VIEWER_CRIMES, 1);
+                FileLogger.WriteLog(g_ErrMsg, LoggingConstants.LOGSOURCE_VIEWER_CRIMES, LoggingConstants.ERROR_LOG);
                 System.Console.WriteLine(err.Message);
             }
 
@@ -93,7 +93,7 @@ namespace DaltaRia.Framework.Common.Configuration
                            "STACK_TRACE: " + err.StackTrace;
 
                 //write to letter log
-                FileLogger.WriteLog(g_ErrMsg, LoggingConstants.LOGSOURCE_VIEWER_CRIMES, 1);
+                FileLogger.WriteLog(g_ErrMsg, LoggingConstants.LOGSOURCE_VIEWER_CRIMES, LoggingConstants.ERROR_LOG);
                 System.Console.WriteLine(err.Message);
             }
 

@@ -69,8 +69,8 @@ namespace DaltaRia.Framework.Common.Text
                 //error log formatting
                 g_CRLF          = TextConstants.CRLF;
                 // LogVals is read as "source^client" to pick the event source and the CLIENT line.
-                g_LogSource     = FileLogger.ParseLogValues(LogVals, 0);
-                g_Client        = FileLogger.ParseLogValues(LogVals, 1);
+                g_LogSource     = FileLogger.ParseLogValues(LogVals, LoggingConstants.EXTERNAL_LOGSOURCE);
+                g_Client        = FileLogger.ParseLogValues(LogVals, LoggingConstants.EXTERNAL_CLIENT);
 
                 g_ErrMsg = "CLIENT: " + g_Client + g_CRLF +
                            "MESSAGE: " + err.Message + g_CRLF +
@@ -78,7 +78,7 @@ namespace DaltaRia.Framework.Common.Text
                            "STACK_TRACE: " + err.StackTrace;
 
                 //write to letter log
-                FileLogger.WriteLog(g_ErrMsg, g_LogSource, 1);
+                FileLogger.WriteLog(g_ErrMsg, g_LogSource, LoggingConstants.ERROR_LOG);
             }//end catch
             return hsPairedVals; 
         }//end PairedValues()
@@ -125,8 +125,8 @@ namespace DaltaRia.Framework.Common.Text
             {
                 //error log formatting
                 g_CRLF          = TextConstants.CRLF;
-                g_LogSource     = FileLogger.ParseLogValues(LogVals, 0);
-                g_Client        = FileLogger.ParseLogValues(LogVals, 1);
+                g_LogSource     = FileLogger.ParseLogValues(LogVals, LoggingConstants.EXTERNAL_LOGSOURCE);
+                g_Client        = FileLogger.ParseLogValues(LogVals, LoggingConstants.EXTERNAL_CLIENT);
 
                 g_ErrMsg = "CLIENT: " + g_Client + g_CRLF +
                            "MESSAGE: " + err.Message + g_CRLF +
@@ -134,7 +134,7 @@ namespace DaltaRia.Framework.Common.Text
                            "STACK_TRACE: " + err.StackTrace;
 
                 //write to letter log
-                FileLogger.WriteLog(g_ErrMsg, g_LogSource, 1);
+                FileLogger.WriteLog(g_ErrMsg, g_LogSource, LoggingConstants.ERROR_LOG);
             }//end catch
             // After an exception the list is not built, so the caller gets an empty list.
             return alJSVals;
@@ -161,8 +161,8 @@ namespace DaltaRia.Framework.Common.Text
             {
                 //error log formatting
                 g_CRLF          = TextConstants.CRLF;
-                g_LogSource     = FileLogger.ParseLogValues(LogVals, 0);
-                g_Client        = FileLogger.ParseLogValues(LogVals, 1);
+                g_LogSource     = FileLogger.ParseLogValues(LogVals, LoggingConstants.EXTERNAL_LOGSOURCE);
+                g_Client        = FileLogger.ParseLogValues(LogVals, LoggingConstants.EXTERNAL_CLIENT);
 
                 g_ErrMsg = "CLIENT: " + g_Client + g_CRLF +
                            "MESSAGE: " + err.Message + g_CRLF +
@@ -170,7 +170,7 @@ namespace DaltaRia.Framework.Common.Text
                            "STACK_TRACE: " + err.StackTrace;
 
                 //write to letter log
-                FileLogger.WriteLog(g_ErrMsg, g_LogSource, 1);
+                FileLogger.WriteLog(g_ErrMsg, g_LogSource, LoggingConstants.ERROR_LOG);
             }//end catch
             // A null table gives an empty list, and keys that can't be compared come back unsorted.
             return alKeys;

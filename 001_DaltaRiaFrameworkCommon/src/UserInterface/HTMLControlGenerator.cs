@@ -66,12 +66,12 @@ namespace DaltaRia.Framework.Common.UserInterface
 			{
 				
 				g_CRLF = TextConstants.CRLF;
-				g_LogSource = FileLogger.ParseLogValues(LogVals, 0);
-				g_Client = FileLogger.ParseLogValues(LogVals, 1);
+				g_LogSource = FileLogger.ParseLogValues(LogVals, LoggingConstants.EXTERNAL_LOGSOURCE);
+				g_Client = FileLogger.ParseLogValues(LogVals, LoggingConstants.EXTERNAL_CLIENT);
 				
 				
 				g_ErrMsg = "CLIENT: " + g_Client + g_CRLF + "MESSAGE: " + e.Message + g_CRLF + "SOURCE: " + e.Source + g_CRLF + "STACK_TRACE: " + e.StackTrace;
-				FileLogger.WriteLog(g_ErrMsg, g_LogSource, 1);
+				FileLogger.WriteLog(g_ErrMsg, g_LogSource, LoggingConstants.ERROR_LOG);
 			}
 		}
 	}

@@ -64,7 +64,7 @@ namespace DaltaRia.Framework.Common.UserInterface
 
 				g_CRLF = TextConstants.CRLF;
 				g_ErrMsg = "CLIENT: " + g_Client + g_CRLF + "MESSAGE: " + exe.Message + g_CRLF + "SOURCE: " + exe.Source + g_CRLF + "STACK_TRACE: " + exe.StackTrace;
-				FileLogger.WriteLog(g_ErrMsg, LoggingConstants.LOGSOURCE_VIEWER_CRIMES, 1);
+				FileLogger.WriteLog(g_ErrMsg, LoggingConstants.LOGSOURCE_VIEWER_CRIMES, LoggingConstants.ERROR_LOG);
 				Response.End();
 			}
 			Server.Transfer(sNewUrl + sURLParams);

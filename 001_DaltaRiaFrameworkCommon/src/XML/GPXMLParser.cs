@@ -243,7 +243,7 @@ namespace DaltaRia.Framework.Common.XML
 						if (AppConstants.SPEnableDebugging == true)
 						{
 							
-							FileLogger.WriteLog("End of File...","End of File...End of File...\n" + m_KeyName + "-->" + m_KeyValue, 1);
+							FileLogger.WriteLog("End of File...","End of File...End of File...\n" + m_KeyName + "-->" + m_KeyValue, LoggingConstants.ERROR_LOG);
 							
 						}
 

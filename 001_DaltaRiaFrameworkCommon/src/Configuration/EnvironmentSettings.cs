@@ -55,7 +55,7 @@ namespace DaltaRia.Framework.Common.Configuration
                            "SOURCE: " + err.Source + g_CRLF +
                            "STACK_TRACE: " + err.StackTrace;
 
-                //write to letter log
+                //write to event log
                 FileLogger.WriteLog(g_ErrMsg, g_LogSource, LoggingConstants.ERROR_LOG);
 			}
 
@@ -88,7 +88,7 @@ namespace DaltaRia.Framework.Common.Configuration
                            "SOURCE: " + err.Source + g_CRLF +
                            "STACK_TRACE: " + err.StackTrace;
 
-                //write to letter log
+                //write to event log
                 FileLogger.WriteLog(g_ErrMsg, g_LogSource, LoggingConstants.ERROR_LOG);
 			}
 

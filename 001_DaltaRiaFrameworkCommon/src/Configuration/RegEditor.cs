@@ -54,7 +54,7 @@ namespace DaltaRia.Framework.Common.Configuration
                            "SOURCE: " + err.Source + g_CRLF +
                            "STACK_TRACE: " + err.StackTrace;
 
-                //write to letter log
+                //write to event log
                 FileLogger.WriteLog(g_ErrMsg, LoggingConstants.LOGSOURCE_VIEWER_CRIMES, LoggingConstants.ERROR_LOG);
                 System.Console.WriteLine(err.Message);
             }
@@ -92,7 +92,7 @@ namespace DaltaRia.Framework.Common.Configuration
                            "SOURCE: " + err.Source + g_CRLF +
                            "STACK_TRACE: " + err.StackTrace;
 
-                //write to letter log
+                //write to event log
                 FileLogger.WriteLog(g_ErrMsg, LoggingConstants.LOGSOURCE_VIEWER_CRIMES, LoggingConstants.ERROR_LOG);
                 System.Console.WriteLine(err.Message);
             }

@@ -6,7 +6,7 @@
 namespace DaltaRia.Framework.Common.Constants
 {
 	/// <summary>
-	/// Specifics all of the ControlConsta nts used.
+	/// Specifics all of the ControlConstants used.
 	/// </summary>
 	public class ControlConstants
 	{

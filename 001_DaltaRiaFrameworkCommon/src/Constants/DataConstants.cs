@@ -4,7 +4,7 @@
 namespace DaltaRia.Framework.Common.Constants
 {
 	/// <summary>
-	/// Specifics all of the DatConstants used.
+	/// Specifics all of the DataConstants used.
 	/// </summary>
 	public class DataConstants
 	{

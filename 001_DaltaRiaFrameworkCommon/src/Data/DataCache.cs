@@ -19,10 +19,10 @@ namespace DaltaRia.Framework.Common.Data
         public static void LookupCache(ref Cache AppCache, string CacheName, string SQLQuery, string ConnString)
         {
             //verify cache requirement
-            DataView ds = (DataView)AppCache.Get(CacheName);
+            DataView myDataView = (DataView)AppCache.Get(CacheName);
 
             //check to see if a value exists in the cache
-            if (ds == null)
+            if (myDataView == null)
             {
                 //lock the app caching resources
                 lock(AppCache)
@@ -32,18 +32,18 @@ namespace DaltaRia.Framework.Common.Data
                     DataFunctions.GetDataSet(SQLQuery).Close();
 
                     SqlConnection myConnection = new SqlConnection(DataFunctions.ConnectionString);
-                    SqlDataAdapter myCommand = new SqlDataAdapter(SQLQuery, myConnection);
+                    SqlDataAdapter myAdapter = new SqlDataAdapter(SQLQuery, myConnection);
                     DataSet myDataSet = new DataSet();
 
                     // Fill opens and closes the adapter's connection itself, and the results are
                     // stored in a table named GPCacheTable.
-                    myCommand.Fill(myDataSet, "GPCacheTable"); // Fill the DataSet with the query results.
+                    myAdapter.Fill(myDataSet, "GPCacheTable"); // Fill the DataSet with the query results.
 
                     //create a sorted & selectable view of any datasource
-	                ds = new DataView(myDataSet.Tables["GPCacheTable"]);
+	                myDataView = new DataView(myDataSet.Tables["GPCacheTable"]);
 
                     // Add the DataView to the Cache. 
-                    AppCache.Insert(CacheName, ds, null, DateTime.MaxValue, new TimeSpan(1, 0, 0, 0));
+                    AppCache.Insert(CacheName, myDataView, null, DateTime.MaxValue, new TimeSpan(1, 0, 0, 0));
                 }
             }
         }

@@ -77,7 +77,7 @@ namespace DaltaRia.Framework.Common.Text
                            "SOURCE: " + err.Source + g_CRLF +
                            "STACK_TRACE: " + err.StackTrace;
 
-                //write to letter log
+                //write to event log
                 FileLogger.WriteLog(g_ErrMsg, g_LogSource, LoggingConstants.ERROR_LOG);
             }//end catch
             return hsPairedVals; 
@@ -133,7 +133,7 @@ namespace DaltaRia.Framework.Common.Text
                            "SOURCE: " + err.Source + g_CRLF +
                            "STACK_TRACE: " + err.StackTrace;
 
-                //write to letter log
+                //write to event log
                 FileLogger.WriteLog(g_ErrMsg, g_LogSource, LoggingConstants.ERROR_LOG);
             }//end catch
             // After an exception the list is not built, so the caller gets an empty list.
@@ -169,7 +169,7 @@ namespace DaltaRia.Framework.Common.Text
                            "SOURCE: " + err.Source + g_CRLF +
                            "STACK_TRACE: " + err.StackTrace;
 
-                //write to letter log
+                //write to event log
                 FileLogger.WriteLog(g_ErrMsg, g_LogSource, LoggingConstants.ERROR_LOG);
             }//end catch
             // A null table gives an empty list, and keys that can't be compared come back unsorted.

@@ -14,7 +14,7 @@ using DaltaRia.Framework.Common.Logging;
 namespace DaltaRia.Framework.Common.UserInterface
 {
 	/// <summary>
-	/// Summary description for ControlGererator.
+	/// Summary description for HTMLControlGenerator.
 	/// </summary>
 	public class HTMLControlGenerator : Control
 	{

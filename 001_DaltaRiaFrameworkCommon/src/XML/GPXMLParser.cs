@@ -115,7 +115,7 @@ namespace DaltaRia.Framework.Common.XML
 			
 			
 			XmlTextReader Rdr = null;
-			StackElements PED;
+			StackElements parser;
 			ChildElement se;
 			int iStartingDepth = 48;
 			se = new ChildElement("junk");
@@ -126,8 +126,8 @@ namespace DaltaRia.Framework.Common.XML
 				Rdr = new XmlTextReader(InputFilename);
 				Rdr.XmlResolver = null;
 
-				PED = new StackElements();
-				se = PED.parse(Rdr);
+				parser = new StackElements();
+				se = parser.parse(Rdr);
 				Rdr.Close();
 
 				if (ElemTagName.Length > 0 )
@@ -152,7 +152,7 @@ namespace DaltaRia.Framework.Common.XML
 			finally
 			{
 				
-				PED = null;
+				parser = null;
 				if (Rdr != null) Rdr.Close();
 				Rdr = null;
 				se  = null;
@@ -169,7 +169,7 @@ namespace DaltaRia.Framework.Common.XML
 			
 			
 			XmlTextReader Rdr = null;
-			StackElements PED;
+			StackElements parser;
 			ChildElement se;
 			int iStartingDepth = 48;
 			se = new ChildElement("junk");
@@ -181,8 +181,8 @@ namespace DaltaRia.Framework.Common.XML
 				Rdr = new XmlTextReader(InputFilename);
 				Rdr.XmlResolver = null;
 
-				PED = new StackElements();
-				se = PED.parse(Rdr);
+				parser = new StackElements();
+				se = parser.parse(Rdr);
 				Rdr.Close();
 
 
@@ -212,7 +212,7 @@ namespace DaltaRia.Framework.Common.XML
 			finally
 			{
 
-				PED = null;
+				parser = null;
 				if (Rdr != null) Rdr.Close();
 				Rdr = null;
 				se  = null;

@@ -563,7 +563,7 @@ Public Class TemplateConstructor
             ' at 55. This leaves a 30-point band for the page title drawn at y 45.
             _gfx.DrawRoundedRectangle(_pen, New XSolidBrush(XColor.FromName(WCConfig._m_box_mod_color)), _rect_x + 10, _rect_y + 25, m_page_width - 20, m_page_height - 60, 15, 15)
             _gfx.DrawRectangle(_pen, XBrushes.White, _rect_x + 10, _rect_y + 55, m_page_width - 20, m_page_height - 80)
-            _font = New XFont(WCConfig._m_box_mod_font, CDbl("12"), XFontStyle.Regular)
+            _font = New XFont(WCConfig._m_box_mod_font, 12, XFontStyle.Regular)
             _data = New XSolidBrush(XColor.FromName(WCConfig._m_box_mod_font_color))
             _gfx.DrawString("Criminal Analysis Report", _font, _data, _rect_x + 30, _rect_y + 45)
 
@@ -614,7 +614,7 @@ Public Class TemplateConstructor
             ' rule at 170, the blocks start at 200, and each label is 25 below the previous value
             ' with its value 15 below the label.
             cursor = 150
-            _font = New XFont(WCConfig._m_rpt_hdr_font, CDbl("18"), XFontStyle.Bold)
+            _font = New XFont(WCConfig._m_rpt_hdr_font, 18, XFontStyle.Bold)
             Dim _title_rect As New XRect(_rect_x + 100, _rect_y + cursor, 300, 0)
             _xrect = _title_rect
             _gfx.DrawString(_display_string, _font, _data, _xrect)
@@ -623,7 +623,7 @@ Public Class TemplateConstructor
             'Report Title Message
             _display_string = "REPORT TITLE"
             cursor = 200
-            _font = New XFont("Arial", CDbl("12"), XFontStyle.Bold)
+            _font = New XFont("Arial", 12, XFontStyle.Bold)
             Dim _map_title_rect As New XRect(_rect_x + 100, _rect_y + cursor, 300, 0)
             _xrect = _map_title_rect
             _gfx.DrawString(_display_string, _font, _data, _xrect)
@@ -631,7 +631,7 @@ Public Class TemplateConstructor
             'Map Title
             _display_string = CStr(Me.Map_Title)
             cursor += 15
-            _font = New XFont("Arial", CDbl("10"), XFontStyle.Italic)
+            _font = New XFont("Arial", 10, XFontStyle.Italic)
             Dim _map_rect As New XRect(_rect_x + 110, _rect_y + cursor, 300, 0)
             _xrect = _map_rect
             _gfx.DrawString(_display_string, _font, _data, _xrect)
@@ -639,7 +639,7 @@ Public Class TemplateConstructor
             'Report Created Message
             _display_string = "REPORT CREATED:"
             cursor += 25
-            _font = New XFont("Arial", CDbl("12"), XFontStyle.Bold)
+            _font = New XFont("Arial", 12, XFontStyle.Bold)
             Dim _created_rect As New XRect(_rect_x + 100, _rect_y + cursor, 300, 0)
             _xrect = _created_rect
             _gfx.DrawString(_display_string, _font, _data, _xrect)
@@ -647,7 +647,7 @@ Public Class TemplateConstructor
             'Report Created Date
             _display_string = CStr(Now())
             cursor += 15
-            _font = New XFont("Arial", CDbl("10"), XFontStyle.Italic)
+            _font = New XFont("Arial", 10, XFontStyle.Italic)
             Dim _createdd_rect As New XRect(_rect_x + 110, _rect_y + cursor, 300, 0)
             _xrect = _createdd_rect
             _gfx.DrawString(_display_string, _font, _data, _xrect)
@@ -655,7 +655,7 @@ Public Class TemplateConstructor
             'Report Analysis Type
             _display_string = "REPORT SEARCH TYPE:"
             cursor += 25
-            _font = New XFont("Arial", CDbl("12"), XFontStyle.Bold)
+            _font = New XFont("Arial", 12, XFontStyle.Bold)
             Dim _type_rect As New XRect(_rect_x + 100, _rect_y + cursor, 300, 0)
             _xrect = _type_rect
             _gfx.DrawString(_display_string, _font, _data, _xrect)
@@ -663,7 +663,7 @@ Public Class TemplateConstructor
             'Report Analysis Type
             _display_string = CStr(_analysis_type)
             cursor += 15
-            _font = New XFont("Arial", CDbl("10"), XFontStyle.Italic)
+            _font = New XFont("Arial", 10, XFontStyle.Italic)
             Dim _rtype_rect As New XRect(_rect_x + 110, _rect_y + cursor, 300, 0)
             _xrect = _rtype_rect
             _gfx.DrawString(_display_string, _font, _data, _xrect)
@@ -671,7 +671,7 @@ Public Class TemplateConstructor
             'Report Analysis Type VALUE
             _display_string = "REPORT SEARCH TYPE (VALUE):"
             cursor += 25
-            _font = New XFont("Arial", CDbl("12"), XFontStyle.Bold)
+            _font = New XFont("Arial", 12, XFontStyle.Bold)
             Dim _value_rect As New XRect(_rect_x + 100, _rect_y + cursor, 300, 0)
             _xrect = _value_rect
             _gfx.DrawString(_display_string, _font, _data, _xrect)
@@ -679,7 +679,7 @@ Public Class TemplateConstructor
             'Report Analysis Type VALUE
             _display_string = CStr(_analysis_value)
             cursor += 15
-            _font = New XFont("Arial", CDbl("10"), XFontStyle.Italic)
+            _font = New XFont("Arial", 10, XFontStyle.Italic)
             Dim _rvalue_rect As New XRect(_rect_x + 110, _rect_y + cursor, 300, 0)
             _xrect = _rvalue_rect
             _gfx.DrawString(_display_string, _font, _data, _xrect)
@@ -687,7 +687,7 @@ Public Class TemplateConstructor
             'Report Search distance
             _display_string = "REPORT SEARCH DISTANCE:"
             cursor += 25
-            _font = New XFont("Arial", CDbl("12"), XFontStyle.Bold)
+            _font = New XFont("Arial", 12, XFontStyle.Bold)
             Dim _dist_rect As New XRect(_rect_x + 100, _rect_y + cursor, 300, 0)
             _xrect = _dist_rect
             _gfx.DrawString(_display_string, _font, _data, _xrect)
@@ -695,7 +695,7 @@ Public Class TemplateConstructor
             'Report Search distance
             _display_string = CStr(_analysis_distance)
             cursor += 15
-            _font = New XFont("Arial", CDbl("10"), XFontStyle.Italic)
+            _font = New XFont("Arial", 10, XFontStyle.Italic)
             Dim _rdist_rect As New XRect(_rect_x + 110, _rect_y + cursor, 300, 0)
             _xrect = _rdist_rect
             _gfx.DrawString(_display_string, _font, _data, _xrect)
@@ -703,7 +703,7 @@ Public Class TemplateConstructor
             'Report Search period
             _display_string = "REPORT SEARCH PERIOD:"
             cursor += 25
-            _font = New XFont("Arial", CDbl("12"), XFontStyle.Bold)
+            _font = New XFont("Arial", 12, XFontStyle.Bold)
             Dim _period_rect As New XRect(_rect_x + 100, _rect_y + cursor, 300, 0)
             _xrect = _period_rect
             _gfx.DrawString(_display_string, _font, _data, _xrect)
@@ -711,7 +711,7 @@ Public Class TemplateConstructor
             'Report Search period
             _display_string = CStr(_analysis_period)
             cursor += 15
-            _font = New XFont("Arial", CDbl("10"), XFontStyle.Italic)
+            _font = New XFont("Arial", 10, XFontStyle.Italic)
             Dim _rebtn_rect As New XRect(_rect_x + 110, _rect_y + cursor, 300, 0)
             _xrect = _rebtn_rect
             _gfx.DrawString(_display_string, _font, _data, _xrect)
@@ -719,7 +719,7 @@ Public Class TemplateConstructor
             'Report Crime Types(s)
             _display_string = "REPORT CRIME TYPES:"
             cursor += 25
-            _font = New XFont("Arial", CDbl("12"), XFontStyle.Bold)
+            _font = New XFont("Arial", 12, XFontStyle.Bold)
             Dim _crtype_rect As New XRect(_rect_x + 100, _rect_y + cursor, 300, 0)
             _xrect = _crtype_rect
             _gfx.DrawString(_display_string, _font, _data, _xrect)
@@ -730,7 +730,7 @@ Public Class TemplateConstructor
             ' can run past the page frame.
             For arr_index = 0 To _checkarray.Length - 1
                 cursor += 15
-                _font = New XFont("Arial", CDbl("10"), XFontStyle.Italic)
+                _font = New XFont("Arial", 10, XFontStyle.Italic)
                 Dim _rcrtypes_rect As New XRect(_rect_x + 110, _rect_y + cursor, 300, 0)
                 _xrect = _rcrtypes_rect
 
@@ -757,7 +757,7 @@ Public Class TemplateConstructor
             _pen = New XPen(XColor.FromName(WCConfig._m_box_mod_bdr_color), 2)
             _gfx.DrawRoundedRectangle(_pen, New XSolidBrush(XColor.FromName(WCConfig._m_box_mod_color)), _rect_x + 10, _rect_y + 25, m_page_width - 20, m_page_height - 60, 15, 15)
             _gfx.DrawRectangle(_pen, XBrushes.White, _rect_x + 10, _rect_y + 55, m_page_width - 20, m_page_height - 80)
-            _font = New XFont(WCConfig._m_box_mod_font, CDbl("12"), XFontStyle.Regular)
+            _font = New XFont(WCConfig._m_box_mod_font, 12, XFontStyle.Regular)
             _data = New XSolidBrush(XColor.FromName(WCConfig._m_box_mod_font_color))
             _gfx.DrawString(m_page_name, _font, _data, _rect_x + 30, _rect_y + 45)
 
@@ -779,7 +779,7 @@ Public Class TemplateConstructor
             _pen = New XPen(XColor.FromName(WCConfig._m_box_mod_bdr_color), 2)
             _gfx.DrawRoundedRectangle(_pen, New XSolidBrush(XColor.FromName(WCConfig._m_box_mod_color)), _rect_x + 10, _rect_y + 25, m_page_width - 20, m_page_height - 60, 15, 15)
             _gfx.DrawRectangle(_pen, XBrushes.White, _rect_x + 10, _rect_y + 55, m_page_width - 20, m_page_height - 80)
-            _font = New XFont(WCConfig._m_box_mod_font, CDbl("12"), XFontStyle.Regular)
+            _font = New XFont(WCConfig._m_box_mod_font, 12, XFontStyle.Regular)
             _data = New XSolidBrush(XColor.FromName(WCConfig._m_box_mod_font_color))
             _gfx.DrawString("Details (pg " & m_page_count & ")", _font, _data, _rect_x + 30, _rect_y + 45)
             ' The first detail page leaves m_cur_pos at 50 before the table, and Box_Dataset adds
@@ -1059,7 +1059,7 @@ Public Class TemplateConstructor
 
         'Draw Criteria One
         _yvalue += 15
-        Font = New XFont("Arial", CDbl("10"), XFontStyle.Regular)
+        Font = New XFont("Arial", 10, XFontStyle.Regular)
         _data = New XSolidBrush(XColor.FromName("blue"))
         gfx.DrawString(Title, Font, _data, _xvalue, _yvalue)
 
@@ -1284,14 +1284,14 @@ Public Class TemplateConstructor
                                                      XLinearGradientMode.Vertical)
 
                 _pen = New XPen(XColor.FromName(WCConfig._m_box_mod_bdr_color), 2)
-                _data = New XSolidBrush(XColor.FromName((WCConfig._m_box_mod_color)))
+                _data = New XSolidBrush(XColor.FromName(WCConfig._m_box_mod_color))
                 ' The frame uses the width and height from the item, but the picture is then drawn
                 ' at its own size, so the two can differ.
                 gfx.DrawRoundedRectangle(_pen, _data, _xvalue, _yvalue, _imgwdt, _imghgt, m_edge_rounding, m_edge_rounding)
                 gfx.DrawRectangle(_pen, XBrushes.White, _xvalue, _yvalue + m_tab_offset, _imgwdt, _imghgt)
 
                 'Set the title
-                tablefont = New XFont(WCConfig._m_box_mod_font, CDbl("12"), XFontStyle.Regular)
+                tablefont = New XFont(WCConfig._m_box_mod_font, 12, XFontStyle.Regular)
                 _data = New XSolidBrush(XColor.FromName(WCConfig._m_box_mod_font_color))
                 gfx.DrawString(_title_str, tablefont, _data, _xvalue + 15, _yvalue + 20)
 
@@ -1302,13 +1302,11 @@ Public Class TemplateConstructor
                 'When loading images with height and width property 0, 0 the pdf does not display an image
                 _pic_size = _pic.Size
                 _imgwdt = CType(_pic_size.Width, Integer)
-                _pic_size = _pic.Size
                 _imghgt = CType(_pic_size.Height, Integer)
 
                 If _imgwdt = 0 And _imghgt = 0 Then
                     _pic_size = _pic.Size
                     _imgwdt = CType(_pic_size.Width, Integer)
-                    _pic_size = _pic.Size
                     _imghgt = CType(_pic_size.Height, Integer)
 
                     ' The inset shrinks the picture on every side. A 600 x 400 image with inset 5
@@ -1502,9 +1500,9 @@ Public Class TemplateConstructor
             _borderfont = New XSolidBrush(XColor.FromName(WCConfig._m_box_mod_font_color))
             _mblack_brush = XBrushes.Black
 
-            _mtitle_font = New XFont("Arial", CDbl("12"), XFontStyle.Bold)
-            _ftitle_font = New XFont("Arial", CDbl("10"), XFontStyle.Bold)
-            _font = New XFont("Arial", CDbl("10"), XFontStyle.Regular)
+            _mtitle_font = New XFont("Arial", 12, XFontStyle.Bold)
+            _ftitle_font = New XFont("Arial", 10, XFontStyle.Bold)
+            _font = New XFont("Arial", 10, XFontStyle.Regular)
 
             _idx = 0
             _row_cnt = 0
@@ -1539,7 +1537,7 @@ Public Class TemplateConstructor
                                 _pen = New XPen(XColor.FromName(WCConfig._m_rpt_hdr_font_color), 2)
                                 gfx.DrawRoundedRectangle(_pen, New XSolidBrush(XColor.FromName(WCConfig._m_box_mod_color)), _rect_x + 10, _rect_y + 25, m_page_width - 20, m_page_height - 60, 15, 15)
                                 gfx.DrawRectangle(_pen, XBrushes.White, _rect_x + 10, _rect_y + 55, m_page_width - 20, m_page_height - 80)
-                                tablefont = New XFont(WCConfig._m_box_mod_font, CDbl("12"), XFontStyle.Regular)
+                                tablefont = New XFont(WCConfig._m_box_mod_font, 12, XFontStyle.Regular)
                                 _data = New XSolidBrush(XColor.FromName(WCConfig._m_box_mod_font_color))
                                 gfx.DrawString("Details (pg " & m_page_count & ")", tablefont, _data, _rect_x + 30, _rect_y + 45)
                                 m_cur_pos += 50
@@ -1564,7 +1562,7 @@ Public Class TemplateConstructor
                                 _pen = New XPen(XColor.FromName(WCConfig._m_box_mod_bdr_color), 2.0)
                                 gfx.DrawRoundedRectangle(_pen, New XSolidBrush(XColor.FromName(WCConfig._m_box_mod_color)), _rect_x + 10, _rect_y + 25, m_page_width - 20, m_page_height - 60, 15, 15)
                                 gfx.DrawRectangle(_pen, XBrushes.White, _rect_x + 10, _rect_y + 55, m_page_width - 20, m_page_height - 80)
-                                tablefont = New XFont(WCConfig._m_box_mod_font, CDbl("12"), XFontStyle.Regular)
+                                tablefont = New XFont(WCConfig._m_box_mod_font, 12, XFontStyle.Regular)
                                 _data = New XSolidBrush(XColor.FromName(WCConfig._m_box_mod_font_color))
                                 gfx.DrawString("Details (pg " & m_page_count & ")", tablefont, _data, _rect_x + 30, _rect_y + 45)
                                 m_cur_pos += 50
@@ -1590,7 +1588,7 @@ Public Class TemplateConstructor
                                 _pen = New XPen(XColor.FromName(WCConfig._m_box_mod_bdr_color), 2)
                                 gfx.DrawRoundedRectangle(_pen, New XSolidBrush(XColor.FromName(WCConfig._m_box_mod_color)), _rect_x + 10, _rect_y + 25, m_page_width - 20, m_page_height - 60, 15, 15)
                                 gfx.DrawRectangle(_pen, XBrushes.White, _rect_x + 10, _rect_y + 55, m_page_width - 20, m_page_height - 80)
-                                tablefont = New XFont(WCConfig._m_box_mod_font, CDbl("12"), XFontStyle.Regular)
+                                tablefont = New XFont(WCConfig._m_box_mod_font, 12, XFontStyle.Regular)
                                 _data = New XSolidBrush(XColor.FromName(WCConfig._m_box_mod_font_color))
                                 gfx.DrawString("Details (pg " & m_page_count & ")", tablefont, _data, _rect_x + 30, _rect_y + 45)
                                 m_cur_pos += 50
@@ -1621,7 +1619,7 @@ Public Class TemplateConstructor
                                     _pen = New XPen(XColor.FromName(WCConfig._m_box_mod_bdr_color), 2)
                                     gfx.DrawRoundedRectangle(_pen, New XSolidBrush(XColor.FromName(WCConfig._m_box_mod_color)), _rect_x + 10, _rect_y + 25, m_page_width - 20, m_page_height - 60, 15, 15)
                                     gfx.DrawRectangle(_pen, XBrushes.White, _rect_x + 10, _rect_y + 55, m_page_width - 20, m_page_height - 80)
-                                    tablefont = New XFont(WCConfig._m_box_mod_font, CDbl("12"), XFontStyle.Regular)
+                                    tablefont = New XFont(WCConfig._m_box_mod_font, 12, XFontStyle.Regular)
                                     _data = New XSolidBrush(XColor.FromName(WCConfig._m_box_mod_font_color))
                                     gfx.DrawString("Details (pg " & m_page_count & ")", tablefont, _data, _rect_x + 30, _rect_y + 45)
                                     m_cur_pos += 50
@@ -1642,7 +1640,7 @@ Public Class TemplateConstructor
                                     _pen = New XPen(XColor.FromName(WCConfig._m_box_mod_bdr_color), 2)
                                     gfx.DrawRoundedRectangle(_pen, New XSolidBrush(XColor.FromName(WCConfig._m_box_mod_color)), _rect_x + 10, _rect_y + 25, m_page_width - 20, m_page_height - 60, 15, 15)
                                     gfx.DrawRectangle(_pen, XBrushes.White, _rect_x + 10, _rect_y + 55, m_page_width - 20, m_page_height - 80)
-                                    tablefont = New XFont(WCConfig._m_box_mod_font, CDbl("12"), XFontStyle.Regular)
+                                    tablefont = New XFont(WCConfig._m_box_mod_font, 12, XFontStyle.Regular)
                                     _data = New XSolidBrush(XColor.FromName(WCConfig._m_box_mod_font_color))
                                     gfx.DrawString("Details (pg " & m_page_count & ")", tablefont, _data, _rect_x + 30, _rect_y + 45)
                                     m_cur_pos += 50
@@ -1666,7 +1664,7 @@ Public Class TemplateConstructor
                                     _pen = New XPen(XColor.FromName(WCConfig._m_box_mod_bdr_color), 2)
                                     gfx.DrawRoundedRectangle(_pen, New XSolidBrush(XColor.FromName(WCConfig._m_box_mod_color)), _rect_x + 10, _rect_y + 25, m_page_width - 20, m_page_height - 60, 15, 15)
                                     gfx.DrawRectangle(_pen, XBrushes.White, _rect_x + 10, _rect_y + 55, m_page_width - 20, m_page_height - 80)
-                                    tablefont = New XFont(WCConfig._m_box_mod_font, CDbl("12"), XFontStyle.Regular)
+                                    tablefont = New XFont(WCConfig._m_box_mod_font, 12, XFontStyle.Regular)
                                     _data = New XSolidBrush(XColor.FromName(WCConfig._m_box_mod_font_color))
                                     gfx.DrawString("Details (pg " & m_page_count & ")", tablefont, _data, _rect_x + 30, _rect_y + 45)
                                     m_cur_pos += 50
@@ -1690,7 +1688,7 @@ Public Class TemplateConstructor
                                     _pen = New XPen(XColor.FromName(WCConfig._m_box_mod_bdr_color), 2)
                                     gfx.DrawRoundedRectangle(_pen, New XSolidBrush(XColor.FromName(WCConfig._m_box_mod_color)), _rect_x + 10, _rect_y + 25, m_page_width - 20, m_page_height - 60, 15, 15)
                                     gfx.DrawRectangle(_pen, XBrushes.White, _rect_x + 10, _rect_y + 55, m_page_width - 20, m_page_height - 80)
-                                    tablefont = New XFont(WCConfig._m_box_mod_font, CDbl("12"), XFontStyle.Regular)
+                                    tablefont = New XFont(WCConfig._m_box_mod_font, 12, XFontStyle.Regular)
                                     _data = New XSolidBrush(XColor.FromName(WCConfig._m_box_mod_font_color))
                                     gfx.DrawString("Details (pg " & m_page_count & ")", tablefont, _data, _rect_x + 30, _rect_y + 45)
                                     m_cur_pos += 50
@@ -2275,7 +2273,7 @@ Public Class TemplateConstructor
 
         Try
             _clr = XBrushes.Black
-            _txt_font = New XFont("Arial", CDbl("7"), XFontStyle.Bold)
+            _txt_font = New XFont("Arial", 7, XFontStyle.Bold)
             ' Drawn 15 points from the left and 16 above the given height, so at y 766 for
             ' portrait letter. The text is always m_copyright.
             _gfx.DrawString(m_copyright, _txt_font, _clr, m_copyright_left_offset, Page_Height - m_copyright_bottom_offset)

@@ -556,8 +556,7 @@ Public Class TemplateConstructor
             m_page_count = m_doc.PageCount
             ' _rect_x, _rect_y, _rect_width and _rect_height are never assigned, so they stay 0
             ' and every box on these pages is placed by the literal offsets alone.
-            Dim _intro_rect As New XRect(_rect_x, _rect_y, _rect_width, _rect_height)
-            _xrect = _intro_rect
+            _xrect = New XRect(_rect_x, _rect_y, _rect_width, _rect_height)
             _pen = New XPen(XColor.FromName(WCConfig._m_box_mod_bdr_color), 2)
             ' The page frame is a rounded box starting 25 points down, with a white panel starting
             ' at 55. This leaves a 30-point band for the page title drawn at y 45.
@@ -615,8 +614,7 @@ Public Class TemplateConstructor
             ' with its value 15 below the label.
             cursor = 150
             _font = New XFont(WCConfig._m_rpt_hdr_font, 18, XFontStyle.Bold)
-            Dim _title_rect As New XRect(_rect_x + 100, _rect_y + cursor, 300, 0)
-            _xrect = _title_rect
+            _xrect = New XRect(_rect_x + 100, _rect_y + cursor, 300, 0)
             _gfx.DrawString(_display_string, _font, _data, _xrect)
             _gfx.DrawLine(_pen, _rect_x + 100, cursor + 20, _rect_x + 500, cursor + 20)
 
@@ -624,104 +622,91 @@ Public Class TemplateConstructor
             _display_string = "REPORT TITLE"
             cursor = 200
             _font = New XFont("Arial", 12, XFontStyle.Bold)
-            Dim _map_title_rect As New XRect(_rect_x + 100, _rect_y + cursor, 300, 0)
-            _xrect = _map_title_rect
+            _xrect = New XRect(_rect_x + 100, _rect_y + cursor, 300, 0)
             _gfx.DrawString(_display_string, _font, _data, _xrect)
 
             'Map Title
             _display_string = CStr(Me.Map_Title)
             cursor += 15
             _font = New XFont("Arial", 10, XFontStyle.Italic)
-            Dim _map_rect As New XRect(_rect_x + 110, _rect_y + cursor, 300, 0)
-            _xrect = _map_rect
+            _xrect = New XRect(_rect_x + 110, _rect_y + cursor, 300, 0)
             _gfx.DrawString(_display_string, _font, _data, _xrect)
 
             'Report Created Message
             _display_string = "REPORT CREATED:"
             cursor += 25
             _font = New XFont("Arial", 12, XFontStyle.Bold)
-            Dim _created_rect As New XRect(_rect_x + 100, _rect_y + cursor, 300, 0)
-            _xrect = _created_rect
+            _xrect = New XRect(_rect_x + 100, _rect_y + cursor, 300, 0)
             _gfx.DrawString(_display_string, _font, _data, _xrect)
 
             'Report Created Date
             _display_string = CStr(Now())
             cursor += 15
             _font = New XFont("Arial", 10, XFontStyle.Italic)
-            Dim _createdd_rect As New XRect(_rect_x + 110, _rect_y + cursor, 300, 0)
-            _xrect = _createdd_rect
+            _xrect = New XRect(_rect_x + 110, _rect_y + cursor, 300, 0)
             _gfx.DrawString(_display_string, _font, _data, _xrect)
 
             'Report Analysis Type
             _display_string = "REPORT SEARCH TYPE:"
             cursor += 25
             _font = New XFont("Arial", 12, XFontStyle.Bold)
-            Dim _type_rect As New XRect(_rect_x + 100, _rect_y + cursor, 300, 0)
-            _xrect = _type_rect
+            _xrect = New XRect(_rect_x + 100, _rect_y + cursor, 300, 0)
             _gfx.DrawString(_display_string, _font, _data, _xrect)
 
             'Report Analysis Type
             _display_string = CStr(_analysis_type)
             cursor += 15
             _font = New XFont("Arial", 10, XFontStyle.Italic)
-            Dim _rtype_rect As New XRect(_rect_x + 110, _rect_y + cursor, 300, 0)
-            _xrect = _rtype_rect
+            _xrect = New XRect(_rect_x + 110, _rect_y + cursor, 300, 0)
             _gfx.DrawString(_display_string, _font, _data, _xrect)
 
             'Report Analysis Type VALUE
             _display_string = "REPORT SEARCH TYPE (VALUE):"
             cursor += 25
             _font = New XFont("Arial", 12, XFontStyle.Bold)
-            Dim _value_rect As New XRect(_rect_x + 100, _rect_y + cursor, 300, 0)
-            _xrect = _value_rect
+            _xrect = New XRect(_rect_x + 100, _rect_y + cursor, 300, 0)
             _gfx.DrawString(_display_string, _font, _data, _xrect)
 
             'Report Analysis Type VALUE
             _display_string = CStr(_analysis_value)
             cursor += 15
             _font = New XFont("Arial", 10, XFontStyle.Italic)
-            Dim _rvalue_rect As New XRect(_rect_x + 110, _rect_y + cursor, 300, 0)
-            _xrect = _rvalue_rect
+            _xrect = New XRect(_rect_x + 110, _rect_y + cursor, 300, 0)
             _gfx.DrawString(_display_string, _font, _data, _xrect)
 
             'Report Search distance
             _display_string = "REPORT SEARCH DISTANCE:"
             cursor += 25
             _font = New XFont("Arial", 12, XFontStyle.Bold)
-            Dim _dist_rect As New XRect(_rect_x + 100, _rect_y + cursor, 300, 0)
-            _xrect = _dist_rect
+            _xrect = New XRect(_rect_x + 100, _rect_y + cursor, 300, 0)
             _gfx.DrawString(_display_string, _font, _data, _xrect)
 
             'Report Search distance
             _display_string = CStr(_analysis_distance)
             cursor += 15
             _font = New XFont("Arial", 10, XFontStyle.Italic)
-            Dim _rdist_rect As New XRect(_rect_x + 110, _rect_y + cursor, 300, 0)
-            _xrect = _rdist_rect
+            _xrect = New XRect(_rect_x + 110, _rect_y + cursor, 300, 0)
             _gfx.DrawString(_display_string, _font, _data, _xrect)
 
             'Report Search period
             _display_string = "REPORT SEARCH PERIOD:"
             cursor += 25
             _font = New XFont("Arial", 12, XFontStyle.Bold)
-            Dim _period_rect As New XRect(_rect_x + 100, _rect_y + cursor, 300, 0)
-            _xrect = _period_rect
+            _xrect = New XRect(_rect_x + 100, _rect_y + cursor, 300, 0)
             _gfx.DrawString(_display_string, _font, _data, _xrect)
 
             'Report Search period
             _display_string = CStr(_analysis_period)
             cursor += 15
             _font = New XFont("Arial", 10, XFontStyle.Italic)
-            Dim _rebtn_rect As New XRect(_rect_x + 110, _rect_y + cursor, 300, 0)
-            _xrect = _rebtn_rect
+            _xrect = New XRect(_rect_x + 110, _rect_y + cursor, 300, 0)
             _gfx.DrawString(_display_string, _font, _data, _xrect)
 
             'Report Crime Types(s)
             _display_string = "REPORT CRIME TYPES:"
             cursor += 25
             _font = New XFont("Arial", 12, XFontStyle.Bold)
-            Dim _crtype_rect As New XRect(_rect_x + 100, _rect_y + cursor, 300, 0)
-            _xrect = _crtype_rect
+            _xrect = New XRect(_rect_x + 100, _rect_y + cursor, 300, 0)
             _gfx.DrawString(_display_string, _font, _data, _xrect)
 
             'Report Crime Types(s)
@@ -731,8 +716,7 @@ Public Class TemplateConstructor
             For arr_index = 0 To _checkarray.Length - 1
                 cursor += 15
                 _font = New XFont("Arial", 10, XFontStyle.Italic)
-                Dim _rcrtypes_rect As New XRect(_rect_x + 110, _rect_y + cursor, 300, 0)
-                _xrect = _rcrtypes_rect
+                _xrect = New XRect(_rect_x + 110, _rect_y + cursor, 300, 0)
 
                 'Display the crime type.
                 _analysis_crimetypes = CStr(_checkarray(arr_index)).Replace("'", "")
@@ -752,8 +736,7 @@ Public Class TemplateConstructor
             SetPage(m_page_height, m_page_width, m_page_count, m_doc, m_Page, _gfx, m_page_name)
             m_page_count = m_doc.PageCount
 
-            Dim _stats_rect As New XRect(_rect_x, _rect_y, _rect_width, _rect_height)
-            _xrect = _stats_rect
+            _xrect = New XRect(_rect_x, _rect_y, _rect_width, _rect_height)
             _pen = New XPen(XColor.FromName(WCConfig._m_box_mod_bdr_color), 2)
             _gfx.DrawRoundedRectangle(_pen, New XSolidBrush(XColor.FromName(WCConfig._m_box_mod_color)), _rect_x + 10, _rect_y + 25, m_page_width - 20, m_page_height - 60, 15, 15)
             _gfx.DrawRectangle(_pen, XBrushes.White, _rect_x + 10, _rect_y + 55, m_page_width - 20, m_page_height - 80)
@@ -774,8 +757,7 @@ Public Class TemplateConstructor
             SetPage(m_page_height, m_page_width, m_page_count, m_doc, m_Page, _gfx, "Details (pg " & m_page_count & ")")
             m_page_count = m_doc.PageCount
 
-            Dim _detail_rect As New XRect(_rect_x, _rect_y, _rect_width, _rect_height)
-            _xrect = _detail_rect
+            _xrect = New XRect(_rect_x, _rect_y, _rect_width, _rect_height)
             _pen = New XPen(XColor.FromName(WCConfig._m_box_mod_bdr_color), 2)
             _gfx.DrawRoundedRectangle(_pen, New XSolidBrush(XColor.FromName(WCConfig._m_box_mod_color)), _rect_x + 10, _rect_y + 25, m_page_width - 20, m_page_height - 60, 15, 15)
             _gfx.DrawRectangle(_pen, XBrushes.White, _rect_x + 10, _rect_y + 55, m_page_width - 20, m_page_height - 80)
@@ -1034,11 +1016,10 @@ Public Class TemplateConstructor
         ' the pen width.
         _pen = New XPen(XColor.FromKnownColor(CType(_boxhash(_temp_keyword & "bxbdr_color"), System.Drawing.KnownColor)), _
                         _boxhash(_temp_keyword & "bxbdr_width"))
-        Dim rect1 As New XRect(_boxhash(_temp_keyword & "bx_x"), _
-                                _boxhash(_temp_keyword & "bx_y"), _
-                                _boxhash(_temp_keyword & "bx_width"), _
-                                _boxhash(_temp_keyword & "bx_height"))
-        _rect = rect1
+        _rect = New XRect(_boxhash(_temp_keyword & "bx_x"), _
+                          _boxhash(_temp_keyword & "bx_y"), _
+                          _boxhash(_temp_keyword & "bx_width"), _
+                          _boxhash(_temp_keyword & "bx_height"))
 
         If _boxhash(_temp_keyword & "bxbrsh_grad_type") = 0 Then
             _lg_style = XLinearGradientMode.Vertical
@@ -1532,8 +1513,7 @@ Public Class TemplateConstructor
                             ' here.
                             If m_cur_pos + _page_adjust >= m_page_max_height - 40 Then
                                 SetPage(m_page_height, m_page_width, m_page_count, m_doc, m_Page, gfx, "Details (pg " & m_page_count & ")")
-                                Dim _datasethead_rect As New XRect(_rect_x, _rect_y, _rect_width, _rect_height)
-                                _rect = _datasethead_rect
+                                _rect = New XRect(_rect_x, _rect_y, _rect_width, _rect_height)
                                 _pen = New XPen(XColor.FromName(WCConfig._m_rpt_hdr_font_color), 2)
                                 gfx.DrawRoundedRectangle(_pen, New XSolidBrush(XColor.FromName(WCConfig._m_box_mod_color)), _rect_x + 10, _rect_y + 25, m_page_width - 20, m_page_height - 60, 15, 15)
                                 gfx.DrawRectangle(_pen, XBrushes.White, _rect_x + 10, _rect_y + 55, m_page_width - 20, m_page_height - 80)
@@ -1557,8 +1537,7 @@ Public Class TemplateConstructor
                             m_cur_pos += 5
                             If m_cur_pos + _page_adjust >= m_page_max_height - 40 Then
                                 SetPage(m_page_height, m_page_width, m_page_count, m_doc, m_Page, gfx, "Details (pg " & m_page_count & ")")
-                                Dim _datasethead_rect As New XRect(_rect_x, _rect_y, _rect_width, _rect_height)
-                                _rect = _datasethead_rect
+                                _rect = New XRect(_rect_x, _rect_y, _rect_width, _rect_height)
                                 _pen = New XPen(XColor.FromName(WCConfig._m_box_mod_bdr_color), 2.0)
                                 gfx.DrawRoundedRectangle(_pen, New XSolidBrush(XColor.FromName(WCConfig._m_box_mod_color)), _rect_x + 10, _rect_y + 25, m_page_width - 20, m_page_height - 60, 15, 15)
                                 gfx.DrawRectangle(_pen, XBrushes.White, _rect_x + 10, _rect_y + 55, m_page_width - 20, m_page_height - 80)
@@ -1583,8 +1562,7 @@ Public Class TemplateConstructor
                             If m_cur_pos + _page_adjust >= m_page_max_height - 40 Then
                                 SetPage(m_page_height, m_page_width, m_page_count, m_doc, m_Page, gfx, "Details (pg " & m_page_count & ")")
 
-                                Dim _datasethead_rect As New XRect(_rect_x, _rect_y, _rect_width, _rect_height)
-                                _rect = _datasethead_rect
+                                _rect = New XRect(_rect_x, _rect_y, _rect_width, _rect_height)
                                 _pen = New XPen(XColor.FromName(WCConfig._m_box_mod_bdr_color), 2)
                                 gfx.DrawRoundedRectangle(_pen, New XSolidBrush(XColor.FromName(WCConfig._m_box_mod_color)), _rect_x + 10, _rect_y + 25, m_page_width - 20, m_page_height - 60, 15, 15)
                                 gfx.DrawRectangle(_pen, XBrushes.White, _rect_x + 10, _rect_y + 55, m_page_width - 20, m_page_height - 80)
@@ -1614,8 +1592,7 @@ Public Class TemplateConstructor
                                 m_cur_pos += 5
                                 If m_cur_pos + _page_adjust >= m_page_max_height - 40 Then
                                     SetPage(m_page_height, m_page_width, m_page_count, m_doc, m_Page, gfx, "Details (pg " & m_page_count & ")")
-                                    Dim _datasethead_rect As New XRect(_rect_x, _rect_y, _rect_width, _rect_height)
-                                    _rect = _datasethead_rect
+                                    _rect = New XRect(_rect_x, _rect_y, _rect_width, _rect_height)
                                     _pen = New XPen(XColor.FromName(WCConfig._m_box_mod_bdr_color), 2)
                                     gfx.DrawRoundedRectangle(_pen, New XSolidBrush(XColor.FromName(WCConfig._m_box_mod_color)), _rect_x + 10, _rect_y + 25, m_page_width - 20, m_page_height - 60, 15, 15)
                                     gfx.DrawRectangle(_pen, XBrushes.White, _rect_x + 10, _rect_y + 55, m_page_width - 20, m_page_height - 80)
@@ -1635,8 +1612,7 @@ Public Class TemplateConstructor
                                 m_cur_pos += 5
                                 If m_cur_pos + _page_adjust >= m_page_max_height - 40 Then
                                     SetPage(m_page_height, m_page_width, m_page_count, m_doc, m_Page, gfx, "Details (pg " & m_page_count & ")")
-                                    Dim _datasethead_rect As New XRect(_rect_x, _rect_y, _rect_width, _rect_height)
-                                    _rect = _datasethead_rect
+                                    _rect = New XRect(_rect_x, _rect_y, _rect_width, _rect_height)
                                     _pen = New XPen(XColor.FromName(WCConfig._m_box_mod_bdr_color), 2)
                                     gfx.DrawRoundedRectangle(_pen, New XSolidBrush(XColor.FromName(WCConfig._m_box_mod_color)), _rect_x + 10, _rect_y + 25, m_page_width - 20, m_page_height - 60, 15, 15)
                                     gfx.DrawRectangle(_pen, XBrushes.White, _rect_x + 10, _rect_y + 55, m_page_width - 20, m_page_height - 80)
@@ -1659,8 +1635,7 @@ Public Class TemplateConstructor
 
                                 If m_cur_pos + _page_adjust >= m_page_max_height - 40 Then
                                     SetPage(m_page_height, m_page_width, m_page_count, m_doc, m_Page, gfx, "Details (pg " & m_page_count & ")")
-                                    Dim _datasethead_rect As New XRect(_rect_x, _rect_y, _rect_width, _rect_height)
-                                    _rect = _datasethead_rect
+                                    _rect = New XRect(_rect_x, _rect_y, _rect_width, _rect_height)
                                     _pen = New XPen(XColor.FromName(WCConfig._m_box_mod_bdr_color), 2)
                                     gfx.DrawRoundedRectangle(_pen, New XSolidBrush(XColor.FromName(WCConfig._m_box_mod_color)), _rect_x + 10, _rect_y + 25, m_page_width - 20, m_page_height - 60, 15, 15)
                                     gfx.DrawRectangle(_pen, XBrushes.White, _rect_x + 10, _rect_y + 55, m_page_width - 20, m_page_height - 80)
@@ -1683,8 +1658,7 @@ Public Class TemplateConstructor
                                 m_cur_pos += 20
                                 If m_cur_pos + _page_adjust >= m_page_max_height - 40 Then
                                     SetPage(m_page_height, m_page_width, m_page_count, m_doc, m_Page, gfx, "Details (pg " & m_page_count & ")")
-                                    Dim _datasethead_rect As New XRect(_rect_x, _rect_y, _rect_width, _rect_height)
-                                    _rect = _datasethead_rect
+                                    _rect = New XRect(_rect_x, _rect_y, _rect_width, _rect_height)
                                     _pen = New XPen(XColor.FromName(WCConfig._m_box_mod_bdr_color), 2)
                                     gfx.DrawRoundedRectangle(_pen, New XSolidBrush(XColor.FromName(WCConfig._m_box_mod_color)), _rect_x + 10, _rect_y + 25, m_page_width - 20, m_page_height - 60, 15, 15)
                                     gfx.DrawRectangle(_pen, XBrushes.White, _rect_x + 10, _rect_y + 55, m_page_width - 20, m_page_height - 80)
@@ -1944,8 +1918,7 @@ Public Class TemplateConstructor
             w = _ary_a(2)
             h = _ary_a(3)
 
-            Dim _table_rect As New XRect(x, y, w, h)
-            _rect = _table_rect
+            _rect = New XRect(x, y, w, h)
             gfx.DrawRectangle(New XSolidBrush(XBrushes.WhiteSmoke), _rect)
             m_cur_pos += 10
 
@@ -2040,8 +2013,7 @@ Public Class TemplateConstructor
             w = _ary_a(2)
             h = _ary_a(3)
 
-            Dim _table_rect As New XRect(x, y, w, h)
-            _rect = _table_rect
+            _rect = New XRect(x, y, w, h)
             gfx.DrawRectangle(New XSolidBrush(XBrushes.WhiteSmoke), _rect)
             m_cur_pos += 10
 

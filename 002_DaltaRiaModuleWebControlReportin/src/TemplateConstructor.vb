@@ -809,7 +809,7 @@ Public Class TemplateConstructor
     Friend Function SetPage(ByVal _page_height As Double, ByVal _page_width As Double, ByVal _page_count As Integer, ByRef _doc As PdfDocument, ByRef _page As PdfPage, ByRef _gfx As XGraphics, Optional ByVal _bookmark As String = "") As Boolean
 
 
-        Dim m_PdfVersion As New XUnit
+        Dim _page_unit As New XUnit
         Dim c_bookMark As PdfOutline
 
         Try
@@ -835,10 +835,10 @@ Public Class TemplateConstructor
 
             ' Width and height are set in points from the values CalcPageSize produced, not from
             ' the page's default size, before the page's graphics are made.
-            m_PdfVersion.Point() = _page_width
-            _doc.Pages(_page_count).Width = m_PdfVersion
-            m_PdfVersion.Point() = _page_height
-            _doc.Pages(_page_count).Height = m_PdfVersion
+            _page_unit.Point() = _page_width
+            _doc.Pages(_page_count).Width = _page_unit
+            _page_unit.Point() = _page_height
+            _doc.Pages(_page_count).Height = _page_unit
             ' Reassigning the ByRef _gfx moves all later drawing by the caller onto the new page.
             _gfx = XGraphics.FromPdfPage(_page)
 
@@ -854,7 +854,7 @@ Public Class TemplateConstructor
             g_ErrMsg = "CLIENT: " & g_Client & g_CRLF & "MESSAGE: " & ex.Message & g_CRLF & "SOURCE: " & ex.Source & g_CRLF & "STACK_TRACE: " & ex.StackTrace
             m_logger.WriteLog(g_ErrMsg, m_log_source, 1)
         Finally
-            m_PdfVersion = Nothing
+            _page_unit = Nothing
             c_bookMark = Nothing
         End Try
     End Function
@@ -1232,7 +1232,7 @@ Public Class TemplateConstructor
 
         Dim _title_str As String = ""
         Dim _img_str As String = ""
-        Dim _img_descrip As String = ""
+        Dim _img_file As String = ""
 
         _radius = 0
         _img_inset = 0
@@ -1248,7 +1248,7 @@ Public Class TemplateConstructor
             For _imgcnt = 0 To _imglist.Length - 1
                 _imgarr = CStr(_imglist(_imgcnt)).Split(CChar("^"))
                 _title_str = _imgarr(0)
-                _img_descrip = _imgarr(1)
+                _img_file = _imgarr(1)
                 _imgsize = CStr(_imgarr(2)).Split(CChar("$"))
                 _imgwdt = CInt(_imgsize(0))
                 _imghgt = CInt(_imgsize(1))
@@ -1277,7 +1277,7 @@ Public Class TemplateConstructor
                 gfx.DrawString(_title_str, tablefont, _data, _xvalue + 15, _yvalue + 20)
 
                 ' Field 1 of the item is the image file loaded here.
-                _pic = XImage.FromFile(_img_descrip)
+                _pic = XImage.FromFile(_img_file)
 
                 'Take the actual height and width of the image
                 'When loading images with height and width property 0, 0 the pdf does not display an image
@@ -1400,7 +1400,7 @@ Public Class TemplateConstructor
         Dim field_name As String = ""
         Dim field_fmt As String = ""
         Dim field_idx As Integer = 0
-        Dim _table_width As String = ""
+        Dim _label_box As String = ""
         Dim _page_adjust As Integer
         Dim _fields_format As String = ""
 
@@ -1408,7 +1408,7 @@ Public Class TemplateConstructor
         Dim _ftitle_font As XFont
         Dim _msolid_brush As XSolidBrush
         Dim _mblack_brush As XBrush
-        Dim _borderfont As XBrush
+        Dim _title_brush As XBrush
         Dim _Dpen As XPen
 
         Dim _font As XFont
@@ -1478,7 +1478,7 @@ Public Class TemplateConstructor
             Next
 
             'Header
-            _borderfont = New XSolidBrush(XColor.FromName(WCConfig._m_box_mod_font_color))
+            _title_brush = New XSolidBrush(XColor.FromName(WCConfig._m_box_mod_font_color))
             _mblack_brush = XBrushes.Black
 
             _mtitle_font = New XFont("Arial", 12, XFontStyle.Bold)
@@ -1531,7 +1531,7 @@ Public Class TemplateConstructor
 
                             ' The heading sits 5 points above its underline, on the page the
                             ' underline is drawn on.
-                            gfx.DrawString(_data_val, _mtitle_font, _borderfont, _xvalue, m_cur_pos - 5)
+                            gfx.DrawString(_data_val, _mtitle_font, _title_brush, _xvalue, m_cur_pos - 5)
                             Build_Line(_Dpen, _boxhash, gfx, m_cur_pos, m_page_width, 40, 100, 0)
 
                             m_cur_pos += 5
@@ -1549,13 +1549,13 @@ Public Class TemplateConstructor
 
                             ' The box spec is "x|y|width|height" for Display_Boxed_Row, here
                             ' "40|90|512|20" in the example above.
-                            _table_width = 40 & "|" & m_cur_pos & "|512|" & 20
+                            _label_box = 40 & "|" & m_cur_pos & "|512|" & 20
 
                             If m_cur_pos < 80 Then
                                 m_cur_pos = 80
                             End If
 
-                            Display_Boxed_Row(gfx, _boxhash, _ftitle_font, _borderfont, _table_width, _fields_format)
+                            Display_Boxed_Row(gfx, _boxhash, _ftitle_font, _title_brush, _label_box, _fields_format)
 
                             m_cur_pos += (5 + 20)
 
@@ -1606,7 +1606,7 @@ Public Class TemplateConstructor
                                     m_cur_pos = 80
                                 End If
 
-                                gfx.DrawString(_data_val, _mtitle_font, _borderfont, _xvalue, m_cur_pos - 5)
+                                gfx.DrawString(_data_val, _mtitle_font, _title_brush, _xvalue, m_cur_pos - 5)
                                 Build_Line(_Dpen, _boxhash, gfx, m_cur_pos, m_page_width, 40, 100, 0)
 
                                 m_cur_pos += 5
@@ -1623,13 +1623,13 @@ Public Class TemplateConstructor
                                 End If
 
                                 ' Headings after the first use a 15-point label box instead of 20.
-                                _table_width = 40 & "|" & m_cur_pos & "|512|" & 15
+                                _label_box = 40 & "|" & m_cur_pos & "|512|" & 15
 
                                 If m_cur_pos < 80 Then
                                     m_cur_pos = 80
                                 End If
 
-                                Display_Boxed_Row(gfx, _boxhash, _ftitle_font, _borderfont, _table_width, _fields_format)
+                                Display_Boxed_Row(gfx, _boxhash, _ftitle_font, _title_brush, _label_box, _fields_format)
 
                                 m_cur_pos += (5 + 20)
 
@@ -1699,7 +1699,7 @@ Public Class TemplateConstructor
             _msolid_brush = Nothing
             _linbrush = Nothing
             _lg_style = 0
-            _borderfont = Nothing
+            _title_brush = Nothing
             _Dpen = Nothing
             tablefont = Nothing
             _data = Nothing
@@ -1728,7 +1728,7 @@ Public Class TemplateConstructor
         Dim _val As String = ""
         Dim _fmt_key As String = ""
         Dim _fmt_spl_val As String = ""
-        Dim _prochar As String = ""
+        Dim _fmt_x As String = ""
 
         Try
             ' Expects "KEY#value" entries separated by "|". For example
@@ -1765,10 +1765,10 @@ Public Class TemplateConstructor
                                 Fields_Format = Fields_Format & "^" & _fmt_spl_val
                             End If
                             If _tmpary_d.Length > 2 Then
-                                _prochar = _tmpary_d(2)
+                                _fmt_x = _tmpary_d(2)
                                 ' An empty x position is written as "0".
-                                If Len(_prochar) < 1 Then _prochar = 0
-                                Fields_Format = Fields_Format & "^" & _prochar
+                                If Len(_fmt_x) < 1 Then _fmt_x = 0
+                                Fields_Format = Fields_Format & "^" & _fmt_x
                             End If
                             Fields_Hash(_key & "_" & _ctrb) = _fmt_key
                         Next
@@ -1838,7 +1838,7 @@ Public Class TemplateConstructor
 
         ' Draws a horizontal rule at Page_Pos - Y_Offset, from X_Inset to X_Inset + Page_Width -
         ' X_Offset. With 40, 100 and 0 on a 612-wide page, it runs from 40 to 552.
-        Dim _lx, _ly, _mx, _my As Integer
+        Dim _x1, _x2, _y1, _y2 As Integer
 
         Try
             ' The break test reads the shared m_cur_pos, not Page_Pos.
@@ -1848,12 +1848,12 @@ Public Class TemplateConstructor
                 m_cur_pos += 40
             End If
 
-            _lx = X_Inset
-            _ly = X_Inset + (Page_Width - X_Offset)
-            _mx = Page_Pos - Y_Offset
-            _my = Page_Pos - Y_Offset
+            _x1 = X_Inset
+            _x2 = X_Inset + (Page_Width - X_Offset)
+            _y1 = Page_Pos - Y_Offset
+            _y2 = Page_Pos - Y_Offset
 
-            gfx.DrawLine(_pen, _lx, _mx, _ly, _my)
+            gfx.DrawLine(_pen, _x1, _y1, _x2, _y2)
 
         Catch ex As Exception
             g_CRLF = TextConstants.CRLF.ToString
@@ -2070,7 +2070,7 @@ Public Class TemplateConstructor
         Dim _prev_crime_type As String = ""
         Dim _crime_type_field As String = ""
         Dim _cur_crime_type_counter As Integer = 0
-        Dim xnv As XSeries
+        Dim _xseries As XSeries
         Dim thick As XUnit
 
         Dim _point_labels As String
@@ -2078,7 +2078,7 @@ Public Class TemplateConstructor
         Try
             _crime_type_field = "CRIME_TYPE"
             _series = _chart.SeriesCollection.AddSeries()
-            xnv = _chart.XValues.AddXSeries
+            _xseries = _chart.XValues.AddXSeries
 
             ' With no rows, the series stays empty and the chart has no slices.
             If m_Dataset.Tables(0).Rows.Count > 0 Then
@@ -2092,7 +2092,7 @@ Public Class TemplateConstructor
                             If UCase(_prev_crime_type) <> UCase(_data_row(_crime_type_field)) Then
                                 '***NEW CRIME TYPE***
                                 _series.Add(_cur_crime_type_counter)
-                                xnv.Add(_prev_crime_type)
+                                _xseries.Add(_prev_crime_type)
 
                                 _cur_crime_type_counter = 0
                                 _prev_crime_type = CStr(_data_row(_crime_type_field))
@@ -2108,7 +2108,7 @@ Public Class TemplateConstructor
 
                 'Add the last crime type
                 _series.Add(_cur_crime_type_counter)
-                xnv.Add(_prev_crime_type)
+                _xseries.Add(_prev_crime_type)
             End If
 
             ' IV. Format plot area
@@ -2136,7 +2136,7 @@ Public Class TemplateConstructor
             g_ErrMsg = "CLIENT: " & g_Client & g_CRLF & "MESSAGE: " & ex.Message & g_CRLF & "SOURCE: " & ex.Source & g_CRLF & "STACK_TRACE: " & ex.StackTrace
             m_logger.WriteLog(g_ErrMsg, m_log_source, 1)
         Finally
-            xnv = Nothing
+            _xseries = Nothing
             _chart = Nothing
             _series = Nothing
             _data_row = Nothing

@@ -137,7 +137,7 @@ Public Class WCConfig
         Dim w_main_fname As String = ""
         Dim w_legend_name As String = ""
 
-        Dim mapExtents As New Mapping
+        Dim w_mapping As New Mapping
 
 
         Try
@@ -189,7 +189,7 @@ Public Class WCConfig
 
                 'GENERATE MAP 
                 'FETCH IMAGES
-                mapExtents.GenerateMap(w_pg_code, w_page_ort, w_map_config, in_map_current, w_ov_fname, w_legend_name, w_main_fname, _m_log_source, m_client_name)
+                w_mapping.GenerateMap(w_pg_code, w_page_ort, w_map_config, in_map_current, w_ov_fname, w_legend_name, w_main_fname, _m_log_source, m_client_name)
 
                 'GET IMAGES FROM WEBFLOW
                 m_map_ov_fname = System.IO.Path.GetFileName(w_ov_fname)

@@ -120,7 +120,7 @@ Partial Public Class Mapping
         Catch ex As Exception
             m_linefeed = TextConstants.CRLF.ToString()
             m_error_desc = "CLIENT: " & m_client_name & m_linefeed & "MESSAGE: " & ex.Message & m_linefeed & "SOURCE: " & ex.Source & m_linefeed & "STACK_TRACE: " & ex.StackTrace
-            FileLogger.WriteLog(m_error_desc, m_log_source, 1)
+            FileLogger.WriteLog(m_error_desc, m_log_source, LoggingConstants.ERROR_LOG)
 
         End Try
 
@@ -163,7 +163,7 @@ Partial Public Class Mapping
 
         Catch ex As Exception
             m_error_desc = "CLIENT: " & m_client_name & vbCrLf & "MESSAGE: " & ex.Message & vbCrLf & "SOURCE: " & ex.Source & vbCrLf & "STACK_TRACE: " & ex.StackTrace
-            FileLogger.WriteLog(m_error_desc, LoggingConstants.LOGSOURCE_VIEWER_CRIMES, 1)
+            FileLogger.WriteLog(m_error_desc, LoggingConstants.LOGSOURCE_VIEWER_CRIMES, LoggingConstants.ERROR_LOG)
 
         End Try
 
@@ -212,7 +212,7 @@ Partial Public Class Mapping
 
         Catch ex As Exception
             m_error_desc = "CLIENT: " & m_client_name & vbCrLf & "MESSAGE: " & ex.Message & vbCrLf & "SOURCE: " & ex.Source & vbCrLf & "STACK_TRACE: " & ex.StackTrace
-            FileLogger.WriteLog(m_error_desc, LoggingConstants.LOGSOURCE_VIEWER_CRIMES, 1)
+            FileLogger.WriteLog(m_error_desc, LoggingConstants.LOGSOURCE_VIEWER_CRIMES, LoggingConstants.ERROR_LOG)
 
         End Try
 
@@ -301,7 +301,7 @@ Partial Public Class Mapping
 
         Catch ex As Exception
             m_error_desc = "CLIENT: " & m_client_name & vbCrLf & "MESSAGE: " & ex.Message & vbCrLf & "SOURCE: " & ex.Source & vbCrLf & "STACK_TRACE: " & ex.StackTrace
-            FileLogger.WriteLog(m_error_desc, LoggingConstants.LOGSOURCE_VIEWER_CRIMES, 1)
+            FileLogger.WriteLog(m_error_desc, LoggingConstants.LOGSOURCE_VIEWER_CRIMES, LoggingConstants.ERROR_LOG)
 
         End Try
 
@@ -484,7 +484,7 @@ Partial Public Class Mapping
 
         Catch ex As Exception
             m_error_desc = "CLIENT: " & m_client_name & vbCrLf & "MESSAGE: " & ex.Message & vbCrLf & "SOURCE: " & ex.Source & vbCrLf & "STACK_TRACE: " & ex.StackTrace
-            FileLogger.WriteLog(m_error_desc, LoggingConstants.LOGSOURCE_VIEWER_CRIMES, 1)
+            FileLogger.WriteLog(m_error_desc, LoggingConstants.LOGSOURCE_VIEWER_CRIMES, LoggingConstants.ERROR_LOG)
 
         End Try
 
@@ -564,7 +564,7 @@ Partial Public Class Mapping
 
         Catch ex As Exception
             m_error_desc = "CLIENT: " & m_client_name & vbCrLf & "MESSAGE: " & ex.Message & vbCrLf & "SOURCE: " & ex.Source & vbCrLf & "STACK_TRACE: " & ex.StackTrace
-            FileLogger.WriteLog(m_error_desc, LoggingConstants.LOGSOURCE_VIEWER_CRIMES, 1)
+            FileLogger.WriteLog(m_error_desc, LoggingConstants.LOGSOURCE_VIEWER_CRIMES, LoggingConstants.ERROR_LOG)
 
         End Try
 
@@ -601,7 +601,7 @@ Partial Public Class Mapping
         Catch ex As Exception
             m_linefeed = TextConstants.CRLF.ToString()
             m_error_desc = "CLIENT: " & m_client_name & m_linefeed & "MESSAGE: " & ex.Message & m_linefeed & "SOURCE: " & ex.Source & m_linefeed & "STACK_TRACE: " & ex.StackTrace
-            FileLogger.WriteLog(m_error_desc, m_log_source, 1)
+            FileLogger.WriteLog(m_error_desc, m_log_source, LoggingConstants.ERROR_LOG)
 
         End Try
 
@@ -659,7 +659,7 @@ Partial Public Class Mapping
         Catch ex As Exception
             m_linefeed = TextConstants.CRLF.ToString()
             m_error_desc = "CLIENT: " & m_client_name & m_linefeed & "MESSAGE: " & ex.Message & m_linefeed & "SOURCE: " & ex.Source & m_linefeed & "STACK_TRACE: " & ex.StackTrace
-            FileLogger.WriteLog(m_error_desc, m_log_source, 1)
+            FileLogger.WriteLog(m_error_desc, m_log_source, LoggingConstants.ERROR_LOG)
 
         End Try
 
@@ -862,7 +862,7 @@ Partial Public Class Mapping
 
         Catch ex As Exception
             m_error_desc = "CLIENT: " & m_client_name & vbCrLf & "MESSAGE: " & ex.Message & vbCrLf & "SOURCE: " & ex.Source & vbCrLf & "STACK_TRACE: " & ex.StackTrace
-            FileLogger.WriteLog(m_error_desc, m_log_source, 1)
+            FileLogger.WriteLog(m_error_desc, m_log_source, LoggingConstants.ERROR_LOG)
 
         End Try
 
@@ -886,7 +886,7 @@ Partial Public Class Mapping
 
         Catch ex As Exception
             m_error_desc = "CLIENT: " & m_client_name & vbCrLf & "MESSAGE: " & ex.Message & vbCrLf & "SOURCE: " & ex.Source & vbCrLf & "STACK_TRACE: " & ex.StackTrace
-            FileLogger.WriteLog(m_error_desc, m_log_source, 1)
+            FileLogger.WriteLog(m_error_desc, m_log_source, LoggingConstants.ERROR_LOG)
 
         End Try
 
@@ -934,8 +934,8 @@ Partial Public Class Mapping
             InitOK_Main = InitMainMapSuccess
             InitOK_OV = InitOverViewMapSuccess
 
-            ' A failed initialization is only logged, at level 3. The steps below still run, and
-            ' any exception they raise is caught and logged at level 1.
+            ' A failed initialization is only logged, as a warning. The steps below still run, and
+            ' any exception they raise is caught and logged as an error.
             If (InitOK_Main = False Or InitOK_OV = False) Then
                 If InitOK_Main = False Then
                     m_error_desc = "Main Map failed to initialize."
@@ -944,7 +944,7 @@ Partial Public Class Mapping
                 If InitOK_OV = False Then
                     m_error_desc = m_error_desc & vbCrLf & "Overview Map failed to initialize."
                 End If
-                FileLogger.WriteLog(m_error_desc, m_log_source, 3)
+                FileLogger.WriteLog(m_error_desc, m_log_source, LoggingConstants.WARNING_LOG)
             End If
 
             ' Zooms to the configured extent only when m_min_x and m_max_x are nonzero. Otherwise
@@ -995,7 +995,7 @@ Partial Public Class Mapping
         Catch ex As Exception
             m_linefeed = TextConstants.CRLF.ToString()
             m_error_desc = "CLIENT: " & m_client_name & m_linefeed & "MESSAGE: " & ex.Message & m_linefeed & "SOURCE: " & ex.Source & m_linefeed & "STACK_TRACE: " & ex.StackTrace
-            FileLogger.WriteLog(m_error_desc, m_log_source, 1)
+            FileLogger.WriteLog(m_error_desc, m_log_source, LoggingConstants.ERROR_LOG)
 
         Finally
             'Release Member Objects

@@ -22,7 +22,7 @@ Partial Public Class Mapping
             InitMainMapSuccess = False
             m_linefeed = TextConstants.CRLF.ToString()
             m_error_desc = "CLIENT: " & m_client_name & m_linefeed & "MESSAGE: " & ex.Message & m_linefeed & "SOURCE: " & ex.Source & m_linefeed & "STACK_TRACE: " & ex.StackTrace
-            FileLogger.WriteLog(m_error_desc, m_log_source, 1)
+            FileLogger.WriteLog(m_error_desc, m_log_source, LoggingConstants.ERROR_LOG)
 
         End Try
 
@@ -40,7 +40,7 @@ Partial Public Class Mapping
             InitOverViewMapSuccess = False
             m_linefeed = TextConstants.CRLF.ToString()
             m_error_desc = "CLIENT: " & m_client_name & m_linefeed & "MESSAGE: " & ex.Message & m_linefeed & "SOURCE: " & ex.Source & m_linefeed & "STACK_TRACE: " & ex.StackTrace
-            FileLogger.WriteLog(m_error_desc, m_log_source, 1)
+            FileLogger.WriteLog(m_error_desc, m_log_source, LoggingConstants.ERROR_LOG)
 
         End Try
 

@@ -284,7 +284,7 @@ Public Class TemplateConstructor
             If Not File.Exists(_pdf_template_fpath) Then
                 g_CRLF = TextConstants.CRLF.ToString
                 g_ErrMsg = "The template file: " & Path.GetFileName(_pdf_template_fpath) & " does not exist." & vbCrLf & vbCrLf
-                m_logger.WriteLog(g_ErrMsg, m_log_source, 3)
+                m_logger.WriteLog(g_ErrMsg, m_log_source, LoggingConstants.WARNING_LOG)
             End If
 
             ' The hashtable filled here is not passed on; each report function loads the template
@@ -305,7 +305,7 @@ Public Class TemplateConstructor
             If m_debug = 1 Then
                 g_CRLF = TextConstants.CRLF.ToString
                 g_ErrMsg = "OUTPUT FILE: " & _report_name
-                m_logger.WriteLog(g_ErrMsg, m_log_source, 5)
+                m_logger.WriteLog(g_ErrMsg, m_log_source, LoggingConstants.INFO_LOG)
             End If
 
             Dim _render As New XGraphicsRtfRenderer
@@ -318,7 +318,7 @@ Public Class TemplateConstructor
         Catch ex As Exception
             g_CRLF = TextConstants.CRLF.ToString
             g_ErrMsg = "CLIENT: " & g_Client & g_CRLF & "MESSAGE: " & ex.Message & g_CRLF & "SOURCE: " & ex.Source & g_CRLF & "STACK_TRACE: " & ex.StackTrace
-            m_logger.WriteLog(g_ErrMsg, m_log_source, 1)
+            m_logger.WriteLog(g_ErrMsg, m_log_source, LoggingConstants.ERROR_LOG)
         Finally
             _pen = Nothing
             _page = Nothing
@@ -403,7 +403,7 @@ Public Class TemplateConstructor
             If m_debug = 1 Then
                 g_CRLF = TextConstants.CRLF.ToString
                 g_ErrMsg = "ELEMENTS COUNT: " & filehash.Count
-                m_logger.WriteLog(g_ErrMsg, m_log_source, 5)
+                m_logger.WriteLog(g_ErrMsg, m_log_source, LoggingConstants.INFO_LOG)
             End If
 
             xmlr.Close()
@@ -411,7 +411,7 @@ Public Class TemplateConstructor
         Catch ex As Exception
             g_CRLF = TextConstants.CRLF.ToString
             g_ErrMsg = "CLIENT: " & g_Client & g_CRLF & "MESSAGE: " & ex.Message & g_CRLF & "SOURCE: " & ex.Source & g_CRLF & "STACK_TRACE: " & ex.StackTrace
-            m_logger.WriteLog(g_ErrMsg, m_log_source, 1)
+            m_logger.WriteLog(g_ErrMsg, m_log_source, LoggingConstants.ERROR_LOG)
         Finally
             ' A template that fails to load is closed too.
             If Not xmlr Is Nothing Then xmlr.Close()
@@ -472,7 +472,7 @@ Public Class TemplateConstructor
             If m_debug = 1 Then
                 g_CRLF = TextConstants.CRLF.ToString
                 g_ErrMsg = "FUNCTION: Report_MapOverview" & vbCrLf & "RETURNS:" & _report_name
-                m_logger.WriteLog(g_ErrMsg, m_log_source, 5)
+                m_logger.WriteLog(g_ErrMsg, m_log_source, LoggingConstants.INFO_LOG)
             End If
 
             _report_name = m_pdf_output_dir & "\" & _report_name
@@ -481,7 +481,7 @@ Public Class TemplateConstructor
         Catch ex As Exception
             g_CRLF = TextConstants.CRLF.ToString
             g_ErrMsg = "CLIENT: " & g_Client & g_CRLF & "MESSAGE: " & ex.Message & g_CRLF & "SOURCE: " & ex.Source & g_CRLF & "STACK_TRACE: " & ex.StackTrace
-            m_logger.WriteLog(g_ErrMsg, m_log_source, 1)
+            m_logger.WriteLog(g_ErrMsg, m_log_source, LoggingConstants.ERROR_LOG)
         Finally
             _xrect = Nothing
             _pen = Nothing
@@ -772,7 +772,7 @@ Public Class TemplateConstructor
             If m_debug = 1 Then
                 g_CRLF = TextConstants.CRLF.ToString
                 g_ErrMsg = "FUNCTION: Report_Crimeview" & vbCrLf & "RETURNS:" & _report_name
-                m_logger.WriteLog(g_ErrMsg, m_log_source, 5)
+                m_logger.WriteLog(g_ErrMsg, m_log_source, LoggingConstants.INFO_LOG)
             End If
 
             _report_name = m_pdf_output_dir & "\" & _report_name
@@ -781,7 +781,7 @@ Public Class TemplateConstructor
         Catch ex As Exception
             g_CRLF = TextConstants.CRLF.ToString
             g_ErrMsg = "CLIENT: " & g_Client & g_CRLF & "MESSAGE: " & ex.Message & g_CRLF & "SOURCE: " & ex.Source & g_CRLF & "STACK_TRACE: " & ex.StackTrace
-            m_logger.WriteLog(g_ErrMsg, m_log_source, 1)
+            m_logger.WriteLog(g_ErrMsg, m_log_source, LoggingConstants.ERROR_LOG)
         Finally
             _data = Nothing
             _font = Nothing
@@ -846,13 +846,13 @@ Public Class TemplateConstructor
             If m_debug = 1 Then
                 g_CRLF = TextConstants.CRLF.ToString
                 g_ErrMsg = "FUNCTION: SetPage" & vbCrLf & "RETURNS: " & _bookmark
-                m_logger.WriteLog(g_ErrMsg, m_log_source, 5)
+                m_logger.WriteLog(g_ErrMsg, m_log_source, LoggingConstants.INFO_LOG)
             End If
 
         Catch ex As Exception
             g_CRLF = TextConstants.CRLF.ToString
             g_ErrMsg = "CLIENT: " & g_Client & g_CRLF & "MESSAGE: " & ex.Message & g_CRLF & "SOURCE: " & ex.Source & g_CRLF & "STACK_TRACE: " & ex.StackTrace
-            m_logger.WriteLog(g_ErrMsg, m_log_source, 1)
+            m_logger.WriteLog(g_ErrMsg, m_log_source, LoggingConstants.ERROR_LOG)
         Finally
             _page_unit = Nothing
             c_bookMark = Nothing
@@ -975,7 +975,7 @@ Public Class TemplateConstructor
         Catch ex As Exception
             g_CRLF = TextConstants.CRLF.ToString
             g_ErrMsg = "CLIENT: " & g_Client & g_CRLF & "MESSAGE: " & ex.Message & g_CRLF & "SOURCE: " & ex.Source & g_CRLF & "STACK_TRACE: " & ex.StackTrace
-            m_logger.WriteLog(g_ErrMsg, m_log_source, 1)
+            m_logger.WriteLog(g_ErrMsg, m_log_source, LoggingConstants.ERROR_LOG)
         Finally
             _color = Nothing
             _font_style = 0
@@ -1084,7 +1084,7 @@ Public Class TemplateConstructor
         Catch ex As Exception
             g_CRLF = TextConstants.CRLF.ToString
             g_ErrMsg = "CLIENT: " & g_Client & g_CRLF & "MESSAGE: " & ex.Message & g_CRLF & "SOURCE: " & ex.Source & g_CRLF & "STACK_TRACE: " & ex.StackTrace
-            m_logger.WriteLog(g_ErrMsg, m_log_source, 1)
+            m_logger.WriteLog(g_ErrMsg, m_log_source, LoggingConstants.ERROR_LOG)
         Finally
             _color = Nothing
             _font_style = 0
@@ -1182,7 +1182,7 @@ Public Class TemplateConstructor
         Catch ex As Exception
             g_CRLF = TextConstants.CRLF.ToString
             g_ErrMsg = "CLIENT: " & g_Client & g_CRLF & "MESSAGE: " & ex.Message & g_CRLF & "SOURCE: " & ex.Source & g_CRLF & "STACK_TRACE: " & ex.StackTrace
-            m_logger.WriteLog(g_ErrMsg, m_log_source, 1)
+            m_logger.WriteLog(g_ErrMsg, m_log_source, LoggingConstants.ERROR_LOG)
         Finally
             _color = Nothing
             _font_style = 0
@@ -1307,7 +1307,7 @@ Public Class TemplateConstructor
         Catch ex As Exception
             g_CRLF = TextConstants.CRLF.ToString
             g_ErrMsg = "CLIENT: " & g_Client & g_CRLF & "MESSAGE: " & ex.Message & g_CRLF & "SOURCE: " & ex.Source & g_CRLF & "STACK_TRACE: " & ex.StackTrace
-            m_logger.WriteLog(g_ErrMsg, m_log_source, 1)
+            m_logger.WriteLog(g_ErrMsg, m_log_source, LoggingConstants.ERROR_LOG)
         Finally
             _imglist = Nothing
             _imgarr = Nothing
@@ -1353,7 +1353,7 @@ Public Class TemplateConstructor
         Catch ex As Exception
             g_CRLF = TextConstants.CRLF.ToString
             g_ErrMsg = "CLIENT: " & g_Client & g_CRLF & "MESSAGE: " & ex.Message & g_CRLF & "SOURCE: " & ex.Source & g_CRLF & "STACK_TRACE: " & ex.StackTrace
-            m_logger.WriteLog(g_ErrMsg, m_log_source, 1)
+            m_logger.WriteLog(g_ErrMsg, m_log_source, LoggingConstants.ERROR_LOG)
         Finally
             _color = Nothing
             _font_style = 0
@@ -1689,7 +1689,7 @@ Public Class TemplateConstructor
         Catch ex As Exception
             g_CRLF = TextConstants.CRLF.ToString
             g_ErrMsg = "CLIENT: " & g_Client & g_CRLF & "MESSAGE: " & ex.Message & g_CRLF & "SOURCE: " & ex.Source & g_CRLF & "STACK_TRACE: " & ex.StackTrace
-            m_logger.WriteLog(g_ErrMsg, m_log_source, 1)
+            m_logger.WriteLog(g_ErrMsg, m_log_source, LoggingConstants.ERROR_LOG)
         Finally
             _dpair = Nothing
             _mtitle_font = Nothing
@@ -1777,7 +1777,7 @@ Public Class TemplateConstructor
         Catch ex As Exception
             g_CRLF = TextConstants.CRLF.ToString
             g_ErrMsg = "CLIENT: " & g_Client & g_CRLF & "MESSAGE: " & ex.Message & g_CRLF & "SOURCE: " & ex.Source & g_CRLF & "STACK_TRACE: " & ex.StackTrace
-            m_logger.WriteLog(g_ErrMsg, m_log_source, 1)
+            m_logger.WriteLog(g_ErrMsg, m_log_source, LoggingConstants.ERROR_LOG)
         Finally
             _tmpary_b = Nothing
             _tmpary_a = Nothing
@@ -1815,7 +1815,7 @@ Public Class TemplateConstructor
         Catch ex As Exception
             g_CRLF = TextConstants.CRLF.ToString
             g_ErrMsg = "CLIENT: " & g_Client & g_CRLF & "MESSAGE: " & ex.Message & g_CRLF & "SOURCE: " & ex.Source & g_CRLF & "STACK_TRACE: " & ex.StackTrace
-            m_logger.WriteLog(g_ErrMsg, m_log_source, 1)
+            m_logger.WriteLog(g_ErrMsg, m_log_source, LoggingConstants.ERROR_LOG)
         Finally
             _array_list = Nothing
             myenum = Nothing
@@ -1858,7 +1858,7 @@ Public Class TemplateConstructor
         Catch ex As Exception
             g_CRLF = TextConstants.CRLF.ToString
             g_ErrMsg = "CLIENT: " & g_Client & g_CRLF & "MESSAGE: " & ex.Message & g_CRLF & "SOURCE: " & ex.Source & g_CRLF & "STACK_TRACE: " & ex.StackTrace
-            m_logger.WriteLog(g_ErrMsg, m_log_source, 1)
+            m_logger.WriteLog(g_ErrMsg, m_log_source, LoggingConstants.ERROR_LOG)
         Finally
         End Try
     End Sub
@@ -1947,7 +1947,7 @@ Public Class TemplateConstructor
         Catch ex As Exception
             g_CRLF = TextConstants.CRLF.ToString
             g_ErrMsg = "CLIENT: " & g_Client & g_CRLF & "MESSAGE: " & ex.Message & g_CRLF & "SOURCE: " & ex.Source & g_CRLF & "STACK_TRACE: " & ex.StackTrace
-            m_logger.WriteLog(g_ErrMsg, m_log_source, 1)
+            m_logger.WriteLog(g_ErrMsg, m_log_source, LoggingConstants.ERROR_LOG)
         Finally
             _ary_a = Nothing
             _rect = Nothing
@@ -2043,7 +2043,7 @@ Public Class TemplateConstructor
         Catch ex As Exception
             g_CRLF = TextConstants.CRLF.ToString
             g_ErrMsg = "CLIENT: " & g_Client & g_CRLF & "MESSAGE: " & ex.Message & g_CRLF & "SOURCE: " & ex.Source & g_CRLF & "STACK_TRACE: " & ex.StackTrace
-            m_logger.WriteLog(g_ErrMsg, m_log_source, 1)
+            m_logger.WriteLog(g_ErrMsg, m_log_source, LoggingConstants.ERROR_LOG)
         Finally
             _ary_a = Nothing
             _rect = Nothing
@@ -2134,7 +2134,7 @@ Public Class TemplateConstructor
         Catch ex As Exception
             g_CRLF = TextConstants.CRLF.ToString
             g_ErrMsg = "CLIENT: " & g_Client & g_CRLF & "MESSAGE: " & ex.Message & g_CRLF & "SOURCE: " & ex.Source & g_CRLF & "STACK_TRACE: " & ex.StackTrace
-            m_logger.WriteLog(g_ErrMsg, m_log_source, 1)
+            m_logger.WriteLog(g_ErrMsg, m_log_source, LoggingConstants.ERROR_LOG)
         Finally
             _xseries = Nothing
             _chart = Nothing
@@ -2220,7 +2220,7 @@ Public Class TemplateConstructor
         Catch ex As Exception
             g_CRLF = TextConstants.CRLF.ToString
             g_ErrMsg = "CLIENT: " & g_Client & g_CRLF & "MESSAGE: " & ex.Message & g_CRLF & "SOURCE: " & ex.Source & g_CRLF & "STACK_TRACE: " & ex.StackTrace
-            m_logger.WriteLog(g_ErrMsg, m_log_source, 1)
+            m_logger.WriteLog(g_ErrMsg, m_log_source, LoggingConstants.ERROR_LOG)
         Finally
             _chart = Nothing
             _series = Nothing
@@ -2252,7 +2252,7 @@ Public Class TemplateConstructor
         Catch ex As Exception
             g_CRLF = TextConstants.CRLF.ToString
             g_ErrMsg = "CLIENT: " & g_Client & g_CRLF & "MESSAGE: " & ex.Message & g_CRLF & "SOURCE: " & ex.Source & g_CRLF & "STACK_TRACE: " & ex.StackTrace
-            m_logger.WriteLog(g_ErrMsg, m_log_source, 1)
+            m_logger.WriteLog(g_ErrMsg, m_log_source, LoggingConstants.ERROR_LOG)
         Finally
             _clr = Nothing
             _txt_font = Nothing

@@ -214,7 +214,7 @@ Public Class WCConfig
                 w_end = Now()
 
                 'REPORT LOG
-                FileLogger.WriteLog("IMAGE LIST: " & _m_image_list, m_log_source, 5)
+                FileLogger.WriteLog("IMAGE LIST: " & _m_image_list, m_log_source, LoggingConstants.INFO_LOG)
             End If
 
             ' The database is read only when a query is set and the report type is nonzero.
@@ -250,9 +250,9 @@ Public Class WCConfig
 
 
                 'REPORT LOG
-                FileLogger.WriteLog("MAP CONFIGURATION : " & w_map_config, m_log_source, 5)
-                FileLogger.WriteLog("IMAGE LIST: " & _m_image_list, m_log_source, 5)
-                FileLogger.WriteLog("PDF GENERATION STARTED: " & w_start & vbCrLf & "PDF GENERATION ENDED: " & w_end, m_log_source, 5)
+                FileLogger.WriteLog("MAP CONFIGURATION : " & w_map_config, m_log_source, LoggingConstants.INFO_LOG)
+                FileLogger.WriteLog("IMAGE LIST: " & _m_image_list, m_log_source, LoggingConstants.INFO_LOG)
+                FileLogger.WriteLog("PDF GENERATION STARTED: " & w_start & vbCrLf & "PDF GENERATION ENDED: " & w_end, m_log_source, LoggingConstants.INFO_LOG)
 
             End If
             ' This is assigned only on the success path, so a failure anywhere above leaves
@@ -267,7 +267,7 @@ Public Class WCConfig
                            "SOURCE: " & ex.Source & m_linefeed & _
                            "STACK_TRACE: " & ex.StackTrace
 
-            FileLogger.WriteLog(m_error_desc, m_log_source, 1)
+            FileLogger.WriteLog(m_error_desc, m_log_source, LoggingConstants.ERROR_LOG)
 
         Finally
 
@@ -331,7 +331,7 @@ Public Class WCConfig
                            "SOURCE: " & ex.Source & m_linefeed & _
                            "STACK_TRACE: " & ex.StackTrace
 
-            FileLogger.WriteLog(m_error_desc, m_log_source, 1)
+            FileLogger.WriteLog(m_error_desc, m_log_source, LoggingConstants.ERROR_LOG)
 
             w_template = Nothing
 

@@ -878,36 +878,36 @@ Public Class TemplateConstructor
         Select Case pg_size
             Case enpage_pagesize.size_letter_85x11
                 If _landscape Then
-                    m_page_width = 792
-                    m_page_height = 612
+                    m_page_width = LETTER_LAND_WIDTH
+                    m_page_height = LETTER_LAND_HEIGHT
                 Else
-                    m_page_width = 612
-                    m_page_height = 792
+                    m_page_width = LETTER_PORT_WIDTH
+                    m_page_height = LETTER_PORT_HEIGHT
                 End If
             Case enpage_pagesize.size_b_size_11x17
                 If _landscape Then
-                    m_page_width = 1224
-                    m_page_height = 792
+                    m_page_width = B_SIZE_LAND_WIDTH
+                    m_page_height = B_SIZE_LAND_HEIGHT
                 Else
-                    m_page_width = 792
-                    m_page_height = 1224
+                    m_page_width = B_SIZE_PORT_WIDTH
+                    m_page_height = B_SIZE_PORT_HEIGHT
                 End If
             Case enpage_pagesize.size_e_size_24x36
                 If _landscape Then
-                    m_page_width = (36 * 72)
-                    m_page_height = (24 * 72)
+                    m_page_width = E_SIZE_LAND_WIDTH
+                    m_page_height = E_SIZE_LAND_HEIGHT
                 Else
-                    m_page_width = (24 * 72)
-                    m_page_height = (36 * 72)
+                    m_page_width = E_SIZE_PORT_WIDTH
+                    m_page_height = E_SIZE_PORT_HEIGHT
                 End If
             ' Any unknown size code falls back to letter.
             Case Else
                 If _landscape Then
-                    m_page_width = 792
-                    m_page_height = 612
+                    m_page_width = LETTER_LAND_WIDTH
+                    m_page_height = LETTER_LAND_HEIGHT
                 Else
-                    m_page_width = 612
-                    m_page_height = 792
+                    m_page_width = LETTER_PORT_WIDTH
+                    m_page_height = LETTER_PORT_HEIGHT
                 End If
         End Select
         Return (m_page_height) & "|" & (m_page_width)

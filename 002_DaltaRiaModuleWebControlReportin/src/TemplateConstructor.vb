@@ -6,7 +6,6 @@ Imports System.Guid
 Imports PdfSharp
 Imports PdfSharp.Pdf
 Imports PdfSharp.Drawing
-Imports PdfSharp.Drawing.Rtf
 Imports PdfSharp.Charting
 
 Imports DaltaRia.Framework.Common
@@ -308,7 +307,6 @@ Public Class TemplateConstructor
                 m_logger.WriteLog(g_ErrMsg, m_log_source, LoggingConstants.INFO_LOG)
             End If
 
-            Dim _render As New XGraphicsRtfRenderer
             m_doc.PageMode = PdfSharp.Pdf.PdfPageMode.UseNone
 
             ' Save must happen before Cleanup in Finally drops the reference to m_doc.

@@ -118,7 +118,7 @@ Partial Public Class Mapping
             m_AIMSConnector.ServerPort = ArcIMSPort
 
         Catch ex As Exception
-            m_linefeed = TextConstants.CRLF.ToString()
+            m_linefeed = TextConstants.CRLF
             m_error_desc = "CLIENT: " & m_client_name & m_linefeed & "MESSAGE: " & ex.Message & m_linefeed & "SOURCE: " & ex.Source & m_linefeed & "STACK_TRACE: " & ex.StackTrace
             FileLogger.WriteLog(m_error_desc, m_log_source, LoggingConstants.ERROR_LOG)
 
@@ -599,7 +599,7 @@ Partial Public Class Mapping
             End If
 
         Catch ex As Exception
-            m_linefeed = TextConstants.CRLF.ToString()
+            m_linefeed = TextConstants.CRLF
             m_error_desc = "CLIENT: " & m_client_name & m_linefeed & "MESSAGE: " & ex.Message & m_linefeed & "SOURCE: " & ex.Source & m_linefeed & "STACK_TRACE: " & ex.StackTrace
             FileLogger.WriteLog(m_error_desc, m_log_source, LoggingConstants.ERROR_LOG)
 
@@ -657,7 +657,7 @@ Partial Public Class Mapping
 
 
         Catch ex As Exception
-            m_linefeed = TextConstants.CRLF.ToString()
+            m_linefeed = TextConstants.CRLF
             m_error_desc = "CLIENT: " & m_client_name & m_linefeed & "MESSAGE: " & ex.Message & m_linefeed & "SOURCE: " & ex.Source & m_linefeed & "STACK_TRACE: " & ex.StackTrace
             FileLogger.WriteLog(m_error_desc, m_log_source, LoggingConstants.ERROR_LOG)
 
@@ -993,7 +993,7 @@ Partial Public Class Mapping
             url_map_legend = mLegend.Url
 
         Catch ex As Exception
-            m_linefeed = TextConstants.CRLF.ToString()
+            m_linefeed = TextConstants.CRLF
             m_error_desc = "CLIENT: " & m_client_name & m_linefeed & "MESSAGE: " & ex.Message & m_linefeed & "SOURCE: " & ex.Source & m_linefeed & "STACK_TRACE: " & ex.StackTrace
             FileLogger.WriteLog(m_error_desc, m_log_source, LoggingConstants.ERROR_LOG)
 

@@ -20,7 +20,7 @@ Partial Public Class Mapping
 
         Catch ex As Exception
             InitMainMapSuccess = False
-            m_linefeed = TextConstants.CRLF.ToString()
+            m_linefeed = TextConstants.CRLF
             m_error_desc = "CLIENT: " & m_client_name & m_linefeed & "MESSAGE: " & ex.Message & m_linefeed & "SOURCE: " & ex.Source & m_linefeed & "STACK_TRACE: " & ex.StackTrace
             FileLogger.WriteLog(m_error_desc, m_log_source, LoggingConstants.ERROR_LOG)
 
@@ -38,7 +38,7 @@ Partial Public Class Mapping
 
         Catch ex As Exception
             InitOverViewMapSuccess = False
-            m_linefeed = TextConstants.CRLF.ToString()
+            m_linefeed = TextConstants.CRLF
             m_error_desc = "CLIENT: " & m_client_name & m_linefeed & "MESSAGE: " & ex.Message & m_linefeed & "SOURCE: " & ex.Source & m_linefeed & "STACK_TRACE: " & ex.StackTrace
             FileLogger.WriteLog(m_error_desc, m_log_source, LoggingConstants.ERROR_LOG)
 

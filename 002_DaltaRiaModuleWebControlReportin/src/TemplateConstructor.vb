@@ -281,7 +281,7 @@ Public Class TemplateConstructor
             ' A missing template is only logged. LoadHash then fails when it reads the file, logs
             ' that too, and the report is built from an empty hash.
             If Not File.Exists(_pdf_template_fpath) Then
-                g_CRLF = TextConstants.CRLF.ToString
+                g_CRLF = TextConstants.CRLF
                 g_ErrMsg = "The template file: " & Path.GetFileName(_pdf_template_fpath) & " does not exist." & vbCrLf & vbCrLf
                 m_logger.WriteLog(g_ErrMsg, m_log_source, LoggingConstants.WARNING_LOG)
             End If
@@ -302,7 +302,7 @@ Public Class TemplateConstructor
                     _report_name = Report_CrimeView(_pdf_template_fpath, _template_type, _page_orient, _page_size, _dynamic_text, _ds)
             End Select
             If m_debug = 1 Then
-                g_CRLF = TextConstants.CRLF.ToString
+                g_CRLF = TextConstants.CRLF
                 g_ErrMsg = "OUTPUT FILE: " & _report_name
                 m_logger.WriteLog(g_ErrMsg, m_log_source, LoggingConstants.INFO_LOG)
             End If
@@ -314,7 +314,7 @@ Public Class TemplateConstructor
             Return _report_name
 
         Catch ex As Exception
-            g_CRLF = TextConstants.CRLF.ToString
+            g_CRLF = TextConstants.CRLF
             g_ErrMsg = "CLIENT: " & g_Client & g_CRLF & "MESSAGE: " & ex.Message & g_CRLF & "SOURCE: " & ex.Source & g_CRLF & "STACK_TRACE: " & ex.StackTrace
             m_logger.WriteLog(g_ErrMsg, m_log_source, LoggingConstants.ERROR_LOG)
         Finally
@@ -399,7 +399,7 @@ Public Class TemplateConstructor
             Loop
 
             If m_debug = 1 Then
-                g_CRLF = TextConstants.CRLF.ToString
+                g_CRLF = TextConstants.CRLF
                 g_ErrMsg = "ELEMENTS COUNT: " & filehash.Count
                 m_logger.WriteLog(g_ErrMsg, m_log_source, LoggingConstants.INFO_LOG)
             End If
@@ -407,7 +407,7 @@ Public Class TemplateConstructor
             xmlr.Close()
             xmlr = Nothing
         Catch ex As Exception
-            g_CRLF = TextConstants.CRLF.ToString
+            g_CRLF = TextConstants.CRLF
             g_ErrMsg = "CLIENT: " & g_Client & g_CRLF & "MESSAGE: " & ex.Message & g_CRLF & "SOURCE: " & ex.Source & g_CRLF & "STACK_TRACE: " & ex.StackTrace
             m_logger.WriteLog(g_ErrMsg, m_log_source, LoggingConstants.ERROR_LOG)
         Finally
@@ -468,7 +468,7 @@ Public Class TemplateConstructor
             BuildPageBox(enbox_type.image_box, _gfx, _pdf_temp_hash, m_page_name)
             Add_Copyright(m_copyright, _gfx, m_page_height)
             If m_debug = 1 Then
-                g_CRLF = TextConstants.CRLF.ToString
+                g_CRLF = TextConstants.CRLF
                 g_ErrMsg = "FUNCTION: Report_MapOverview" & vbCrLf & "RETURNS:" & _report_name
                 m_logger.WriteLog(g_ErrMsg, m_log_source, LoggingConstants.INFO_LOG)
             End If
@@ -477,7 +477,7 @@ Public Class TemplateConstructor
             Return _report_name
 
         Catch ex As Exception
-            g_CRLF = TextConstants.CRLF.ToString
+            g_CRLF = TextConstants.CRLF
             g_ErrMsg = "CLIENT: " & g_Client & g_CRLF & "MESSAGE: " & ex.Message & g_CRLF & "SOURCE: " & ex.Source & g_CRLF & "STACK_TRACE: " & ex.StackTrace
             m_logger.WriteLog(g_ErrMsg, m_log_source, LoggingConstants.ERROR_LOG)
         Finally
@@ -768,7 +768,7 @@ Public Class TemplateConstructor
             BuildPageBox(enbox_type.dataset_box, _gfx, _pdf_temp_hash, _dynamic_text)
 
             If m_debug = 1 Then
-                g_CRLF = TextConstants.CRLF.ToString
+                g_CRLF = TextConstants.CRLF
                 g_ErrMsg = "FUNCTION: Report_Crimeview" & vbCrLf & "RETURNS:" & _report_name
                 m_logger.WriteLog(g_ErrMsg, m_log_source, LoggingConstants.INFO_LOG)
             End If
@@ -777,7 +777,7 @@ Public Class TemplateConstructor
             Return _report_name
 
         Catch ex As Exception
-            g_CRLF = TextConstants.CRLF.ToString
+            g_CRLF = TextConstants.CRLF
             g_ErrMsg = "CLIENT: " & g_Client & g_CRLF & "MESSAGE: " & ex.Message & g_CRLF & "SOURCE: " & ex.Source & g_CRLF & "STACK_TRACE: " & ex.StackTrace
             m_logger.WriteLog(g_ErrMsg, m_log_source, LoggingConstants.ERROR_LOG)
         Finally
@@ -842,13 +842,13 @@ Public Class TemplateConstructor
 
 
             If m_debug = 1 Then
-                g_CRLF = TextConstants.CRLF.ToString
+                g_CRLF = TextConstants.CRLF
                 g_ErrMsg = "FUNCTION: SetPage" & vbCrLf & "RETURNS: " & _bookmark
                 m_logger.WriteLog(g_ErrMsg, m_log_source, LoggingConstants.INFO_LOG)
             End If
 
         Catch ex As Exception
-            g_CRLF = TextConstants.CRLF.ToString
+            g_CRLF = TextConstants.CRLF
             g_ErrMsg = "CLIENT: " & g_Client & g_CRLF & "MESSAGE: " & ex.Message & g_CRLF & "SOURCE: " & ex.Source & g_CRLF & "STACK_TRACE: " & ex.StackTrace
             m_logger.WriteLog(g_ErrMsg, m_log_source, LoggingConstants.ERROR_LOG)
         Finally
@@ -971,7 +971,7 @@ Public Class TemplateConstructor
                 _boxhash(_temp_keyword & "bx_width") = _margin_r
             End If
         Catch ex As Exception
-            g_CRLF = TextConstants.CRLF.ToString
+            g_CRLF = TextConstants.CRLF
             g_ErrMsg = "CLIENT: " & g_Client & g_CRLF & "MESSAGE: " & ex.Message & g_CRLF & "SOURCE: " & ex.Source & g_CRLF & "STACK_TRACE: " & ex.StackTrace
             m_logger.WriteLog(g_ErrMsg, m_log_source, LoggingConstants.ERROR_LOG)
         Finally
@@ -1080,7 +1080,7 @@ Public Class TemplateConstructor
                 _boxhash(_temp_keyword & "bx_width") = _margin_r
             End If
         Catch ex As Exception
-            g_CRLF = TextConstants.CRLF.ToString
+            g_CRLF = TextConstants.CRLF
             g_ErrMsg = "CLIENT: " & g_Client & g_CRLF & "MESSAGE: " & ex.Message & g_CRLF & "SOURCE: " & ex.Source & g_CRLF & "STACK_TRACE: " & ex.StackTrace
             m_logger.WriteLog(g_ErrMsg, m_log_source, LoggingConstants.ERROR_LOG)
         Finally
@@ -1178,7 +1178,7 @@ Public Class TemplateConstructor
                 _boxhash(_temp_keyword & "bx_width") = _margin_r
             End If
         Catch ex As Exception
-            g_CRLF = TextConstants.CRLF.ToString
+            g_CRLF = TextConstants.CRLF
             g_ErrMsg = "CLIENT: " & g_Client & g_CRLF & "MESSAGE: " & ex.Message & g_CRLF & "SOURCE: " & ex.Source & g_CRLF & "STACK_TRACE: " & ex.StackTrace
             m_logger.WriteLog(g_ErrMsg, m_log_source, LoggingConstants.ERROR_LOG)
         Finally
@@ -1303,7 +1303,7 @@ Public Class TemplateConstructor
             gfx.Save()
 
         Catch ex As Exception
-            g_CRLF = TextConstants.CRLF.ToString
+            g_CRLF = TextConstants.CRLF
             g_ErrMsg = "CLIENT: " & g_Client & g_CRLF & "MESSAGE: " & ex.Message & g_CRLF & "SOURCE: " & ex.Source & g_CRLF & "STACK_TRACE: " & ex.StackTrace
             m_logger.WriteLog(g_ErrMsg, m_log_source, LoggingConstants.ERROR_LOG)
         Finally
@@ -1349,7 +1349,7 @@ Public Class TemplateConstructor
                 _boxhash(_temp_keyword & "bx_width") = _margin_r
             End If
         Catch ex As Exception
-            g_CRLF = TextConstants.CRLF.ToString
+            g_CRLF = TextConstants.CRLF
             g_ErrMsg = "CLIENT: " & g_Client & g_CRLF & "MESSAGE: " & ex.Message & g_CRLF & "SOURCE: " & ex.Source & g_CRLF & "STACK_TRACE: " & ex.StackTrace
             m_logger.WriteLog(g_ErrMsg, m_log_source, LoggingConstants.ERROR_LOG)
         Finally
@@ -1685,7 +1685,7 @@ Public Class TemplateConstructor
             ' Saves the graphics state of whichever page the table ended on.
             gfx.Save()
         Catch ex As Exception
-            g_CRLF = TextConstants.CRLF.ToString
+            g_CRLF = TextConstants.CRLF
             g_ErrMsg = "CLIENT: " & g_Client & g_CRLF & "MESSAGE: " & ex.Message & g_CRLF & "SOURCE: " & ex.Source & g_CRLF & "STACK_TRACE: " & ex.StackTrace
             m_logger.WriteLog(g_ErrMsg, m_log_source, LoggingConstants.ERROR_LOG)
         Finally
@@ -1773,7 +1773,7 @@ Public Class TemplateConstructor
                 End Select
             Next
         Catch ex As Exception
-            g_CRLF = TextConstants.CRLF.ToString
+            g_CRLF = TextConstants.CRLF
             g_ErrMsg = "CLIENT: " & g_Client & g_CRLF & "MESSAGE: " & ex.Message & g_CRLF & "SOURCE: " & ex.Source & g_CRLF & "STACK_TRACE: " & ex.StackTrace
             m_logger.WriteLog(g_ErrMsg, m_log_source, LoggingConstants.ERROR_LOG)
         Finally
@@ -1811,7 +1811,7 @@ Public Class TemplateConstructor
             ' Nothing there does not empty the result.
             Return _array_list
         Catch ex As Exception
-            g_CRLF = TextConstants.CRLF.ToString
+            g_CRLF = TextConstants.CRLF
             g_ErrMsg = "CLIENT: " & g_Client & g_CRLF & "MESSAGE: " & ex.Message & g_CRLF & "SOURCE: " & ex.Source & g_CRLF & "STACK_TRACE: " & ex.StackTrace
             m_logger.WriteLog(g_ErrMsg, m_log_source, LoggingConstants.ERROR_LOG)
         Finally
@@ -1854,7 +1854,7 @@ Public Class TemplateConstructor
             gfx.DrawLine(_pen, _x1, _y1, _x2, _y2)
 
         Catch ex As Exception
-            g_CRLF = TextConstants.CRLF.ToString
+            g_CRLF = TextConstants.CRLF
             g_ErrMsg = "CLIENT: " & g_Client & g_CRLF & "MESSAGE: " & ex.Message & g_CRLF & "SOURCE: " & ex.Source & g_CRLF & "STACK_TRACE: " & ex.StackTrace
             m_logger.WriteLog(g_ErrMsg, m_log_source, LoggingConstants.ERROR_LOG)
         Finally
@@ -1943,7 +1943,7 @@ Public Class TemplateConstructor
             Next
 
         Catch ex As Exception
-            g_CRLF = TextConstants.CRLF.ToString
+            g_CRLF = TextConstants.CRLF
             g_ErrMsg = "CLIENT: " & g_Client & g_CRLF & "MESSAGE: " & ex.Message & g_CRLF & "SOURCE: " & ex.Source & g_CRLF & "STACK_TRACE: " & ex.StackTrace
             m_logger.WriteLog(g_ErrMsg, m_log_source, LoggingConstants.ERROR_LOG)
         Finally
@@ -2039,7 +2039,7 @@ Public Class TemplateConstructor
             Next
 
         Catch ex As Exception
-            g_CRLF = TextConstants.CRLF.ToString
+            g_CRLF = TextConstants.CRLF
             g_ErrMsg = "CLIENT: " & g_Client & g_CRLF & "MESSAGE: " & ex.Message & g_CRLF & "SOURCE: " & ex.Source & g_CRLF & "STACK_TRACE: " & ex.StackTrace
             m_logger.WriteLog(g_ErrMsg, m_log_source, LoggingConstants.ERROR_LOG)
         Finally
@@ -2130,7 +2130,7 @@ Public Class TemplateConstructor
             ' still gets the chart.
             Return _chart
         Catch ex As Exception
-            g_CRLF = TextConstants.CRLF.ToString
+            g_CRLF = TextConstants.CRLF
             g_ErrMsg = "CLIENT: " & g_Client & g_CRLF & "MESSAGE: " & ex.Message & g_CRLF & "SOURCE: " & ex.Source & g_CRLF & "STACK_TRACE: " & ex.StackTrace
             m_logger.WriteLog(g_ErrMsg, m_log_source, LoggingConstants.ERROR_LOG)
         Finally
@@ -2216,7 +2216,7 @@ Public Class TemplateConstructor
 
             Return _chart
         Catch ex As Exception
-            g_CRLF = TextConstants.CRLF.ToString
+            g_CRLF = TextConstants.CRLF
             g_ErrMsg = "CLIENT: " & g_Client & g_CRLF & "MESSAGE: " & ex.Message & g_CRLF & "SOURCE: " & ex.Source & g_CRLF & "STACK_TRACE: " & ex.StackTrace
             m_logger.WriteLog(g_ErrMsg, m_log_source, LoggingConstants.ERROR_LOG)
         Finally
@@ -2248,7 +2248,7 @@ Public Class TemplateConstructor
             ' portrait letter. The text is always m_copyright.
             _gfx.DrawString(m_copyright, _txt_font, _clr, m_copyright_left_offset, Page_Height - m_copyright_bottom_offset)
         Catch ex As Exception
-            g_CRLF = TextConstants.CRLF.ToString
+            g_CRLF = TextConstants.CRLF
             g_ErrMsg = "CLIENT: " & g_Client & g_CRLF & "MESSAGE: " & ex.Message & g_CRLF & "SOURCE: " & ex.Source & g_CRLF & "STACK_TRACE: " & ex.StackTrace
             m_logger.WriteLog(g_ErrMsg, m_log_source, LoggingConstants.ERROR_LOG)
         Finally

@@ -260,7 +260,7 @@ Public Class WCConfig
             EX_Report = w_html_body
 
         Catch ex As Exception
-            m_linefeed = TextConstants.CRLF.ToString()
+            m_linefeed = TextConstants.CRLF
 
             m_error_desc = "CLIENT: " & m_client_name & m_linefeed & _
                            "MESSAGE: " & ex.Message & m_linefeed & _
@@ -324,7 +324,7 @@ Public Class WCConfig
             Return w_img_config
 
         Catch ex As Exception
-            m_linefeed = TextConstants.CRLF.ToString()
+            m_linefeed = TextConstants.CRLF
 
             m_error_desc = "CLIENT: " & m_client_name & m_linefeed & _
                            "MESSAGE: " & ex.Message & m_linefeed & _

@@ -1410,9 +1410,6 @@ Public Class TemplateConstructor
         Dim _Dpen As XPen
 
         Dim _font As XFont
-        Dim _author_str As String
-        Dim _row_price As Decimal
-        Dim _row_author As String
         Dim _lin_ctr As Integer = 0
 
         Dim _str_format_list As ArrayList
@@ -1797,14 +1794,14 @@ Public Class TemplateConstructor
         Dim _array_list As New ArrayList
         Dim _varpair As String
         Dim retary As ArrayList
-        Dim _udval As String
+        Dim _key As String
         Dim _appval As String
 
         Try
             myenum.Reset()
             While myenum.MoveNext
-                _udval = CStr(myenum.Key)
-                _array_list.Add(_udval)
+                _key = CStr(myenum.Key)
+                _array_list.Add(_key)
                 idx = idx + 1
             End While
             ' Finally runs after the list is captured for return, so setting _array_list to
